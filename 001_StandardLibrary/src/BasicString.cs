@@ -13,7 +13,7 @@ internal unsafe struct BasicString
         *(int*)((nint)dest + 20) = 15;
         *(int*)((nint)dest + 16) = 0;
         *(sbyte*)dest = 0;
-        Module1.ya(dest, src, 0u, uint.MaxValue);
+        Module1.AssignBlockPart((Native.ValueBlock*)dest, (Native.ValueBlock*)src, 0u, uint.MaxValue);
     }
 
     [System.Runtime.CompilerServices.SpecialName]
@@ -23,7 +23,7 @@ internal unsafe struct BasicString
         // text sits inline and nothing is freed.
         if (16u <= (uint)(*(int*)((nint)str + 20)))
         {
-            Module1.delete(*(int*)str);
+            Module1.delete((void*)(*(int*)str));
         }
 
         *(int*)((nint)str + 20) = 15;

@@ -1227,7 +1227,7 @@ internal partial class Module1
 
     internal unsafe static void DestroyItemRange(Native.ItemVector* self, CItem** _First, CItem** _Last)
     {
-        DestroyItems(_First, _Last, (Native.ValueRef*)((nint)self + 8));
+        DestroyItems(_First, _Last, (Native.ValueRef*)((nint)self + 8), ItemPointerCategory(&_First, &_Last));
     }
 
     /// <summary>
@@ -1982,7 +1982,7 @@ internal partial class Module1
 
     internal unsafe static CControlItem** FillControlItems(Native.ControlItemVector* self, CControlItem** _Ptr, uint _Count, CControlItem** _Val)
     {
-        FillControlItemsUnchecked(_Ptr, _Count, _Val, (Native.ValueCell*)((nint)self + 8));
+        FillControlItemsChecked(_Ptr, _Count, _Val, (Native.ValueCell*)((nint)self + 8), ControlPointerCategory(&_Ptr, &_Ptr), default(Native._Range_checked_iterator_tag));
         // Returns the slot just past the filled range. For example, filling 5 slots from p returns
         // p plus 20 bytes.
         CControlItem** result = (CControlItem**)((nint)_Ptr + (int)(_Count * 4u));
@@ -2040,7 +2040,7 @@ internal partial class Module1
 
     internal unsafe static void DestroyControlItemRange(Native.ControlItemVector* self, CControlItem** _First, CControlItem** _Last)
     {
-        DestroyControlItems(_First, _Last, (Native.ValueCell*)((nint)self + 8));
+        DestroyControlItems(_First, _Last, (Native.ValueCell*)((nint)self + 8), ControlPointerCategory(&_First, &_Last));
     }
 
     internal unsafe static void DeallocateControlItems(Native.ValueCell* self, CControlItem** _Ptr, uint count)
@@ -2122,7 +2122,7 @@ internal partial class Module1
 
     internal unsafe static CControlItem** CopyControlItems(Native.ControlItemVector* self, CControlItem** _First, CControlItem** _Last, CControlItem** _Ptr)
     {
-        CControlItem** result = CopyControlItemsUnchecked(_First, _Last, _Ptr, (Native.ValueCell*)((nint)self + 8));
+        CControlItem** result = CopyControlItemsForward(_First, _Last, _Ptr, (Native.ValueCell*)((nint)self + 8), ControlPointerCategory(&_First, &_Last), default(Native._Range_checked_iterator_tag));
         return result;
     }
 
@@ -2138,7 +2138,7 @@ internal partial class Module1
 
     internal unsafe static void FillControlItemsChecked(CControlItem** _First, uint _Count, CControlItem** _Val, Native.ValueCell* allocator, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
-        FillControlItemsRaw(_First, _Count, _Val);
+        FillControlItemCount(_First, _Count, _Val, checkedTag);
     }
 
     internal unsafe static void DestroyControlItems(CControlItem** _First, CControlItem** _Last, Native.ValueCell* _Al, Native._Scalar_ptr_iterator_tag pointerTag)
@@ -2175,7 +2175,7 @@ internal partial class Module1
 
     internal unsafe static CControlItem** MoveControlItems(CControlItem** _First, CControlItem** _Last, CControlItem** _Dest, Native.ValueCell* _Al, Native._Undefined_move_tag moveTag, Native._Range_checked_iterator_tag checkedTag)
     {
-        CControlItem** result = CopyControlItemsAllocated(_First, _Last, _Dest, _Al);
+        CControlItem** result = CopyControlItemsForward(_First, _Last, _Dest, _Al, ControlPointerCategory(&_First, &_Last), checkedTag);
         return result;
     }
 
@@ -2364,7 +2364,7 @@ internal partial class Module1
 
     internal unsafe static void DestroyBlockRange(Native.BlockVector* self, Native.ValueBlock* _First, Native.ValueBlock* _Last)
     {
-        DestroyBlocks(_First, _Last, (Native.ValueSpan*)((nint)self + 8));
+        DestroyBlocks(_First, _Last, (Native.ValueSpan*)((nint)self + 8), BlockPointerCategory(&_First, &_Last));
     }
 
     internal unsafe static void TidyBlocks(Native.BlockVector* self)
@@ -3076,7 +3076,7 @@ internal partial class Module1
 
     internal unsafe static CItem** FillItems(Native.ItemVector* self, CItem** _Ptr, uint _Count, CItem** _Val)
     {
-        FillItemsUnchecked(_Ptr, _Count, _Val, (Native.ValueRef*)((nint)self + 8));
+        FillItemsChecked(_Ptr, _Count, _Val, (Native.ValueRef*)((nint)self + 8), ItemPointerCategory(&_Ptr, &_Ptr), default(Native._Range_checked_iterator_tag));
         CItem** result = (CItem**)((nint)_Ptr + (int)(_Count * 4u));
         return result;
     }
@@ -3219,13 +3219,13 @@ internal partial class Module1
 
     internal unsafe static CItem** CopyItems(Native.ItemVector* self, CItem** _First, CItem** _Last, CItem** _Ptr)
     {
-        CItem** result = CopyItemsUnchecked(_First, _Last, _Ptr, (Native.ValueRef*)((nint)self + 8));
+        CItem** result = CopyItemsToDest(_First, _Last, _Ptr, (Native.ValueRef*)((nint)self + 8), ItemPointerCategory(&_First, &_Last), default(Native._Range_checked_iterator_tag));
         return result;
     }
 
     internal unsafe static void FillItemsChecked(CItem** _First, uint _Count, CItem** _Val, Native.ValueRef* allocator, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
-        FillItemsRaw(_First, _Count, _Val);
+        FillItemCount(_First, _Count, _Val, checkedTag);
     }
 
     internal unsafe static void FillItemRange(CItem** _First, CItem** _Last, CItem** _Val)
@@ -3244,7 +3244,7 @@ internal partial class Module1
 
     internal unsafe static CItem** MoveItems(CItem** _First, CItem** _Last, CItem** _Dest, Native.ValueRef* _Al, Native._Undefined_move_tag moveTag, Native._Range_checked_iterator_tag checkedTag)
     {
-        CItem** result = CopyItemsAllocated(_First, _Last, _Dest, _Al);
+        CItem** result = CopyItemsToDest(_First, _Last, _Dest, _Al, ItemPointerCategory(&_First, &_Last), checkedTag);
         return result;
     }
 
@@ -3691,7 +3691,7 @@ internal partial class Module1
 
     internal unsafe static void DestroyVariableRange(Native.VariableVector* self, APIDymosim.VariableDescription* _First, APIDymosim.VariableDescription* _Last)
     {
-        DestroyVariables(_First, _Last, (Native.ValueNode*)((nint)self + 8));
+        DestroyVariables(_First, _Last, (Native.ValueNode*)((nint)self + 8), VariablePointerCategory(&_First, &_Last));
     }
 
     internal unsafe static void DeallocateVariables(Native.ValueNode* self, APIDymosim.VariableDescription* _Ptr, uint count)
