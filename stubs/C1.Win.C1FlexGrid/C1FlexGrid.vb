@@ -7,8 +7,7 @@ Namespace C1.Win.C1FlexGrid
         Inherits DataGridView
 
         Private ReadOnly rowList As RowCollection
-        Private columnText As String
-        Private styleList As CellStyleCollection
+        Public Styles As CellStyleCollection
 
         Public Sub New()
             rowList = New RowCollection(Me)
@@ -18,12 +17,8 @@ Namespace C1.Win.C1FlexGrid
         End Sub
 
         ' "count,...,Columns:0{Width:w;Caption:"text";AllowEditing:False;}<tab>1{...}<tab>"
-        Public Property ColumnInfo() As String
-            Get
-                Return columnText
-            End Get
+        Public WriteOnly Property ColumnInfo() As String
             Set(ByVal value As String)
-                columnText = value
                 Dim parts() As String = value.Split(","c)
                 ColumnCount = CInt(parts(0))
                 Dim spec As String
@@ -62,15 +57,6 @@ Namespace C1.Win.C1FlexGrid
             Get
                 Return Columns
             End Get
-        End Property
-
-        Public Property Styles() As CellStyleCollection
-            Get
-                Return styleList
-            End Get
-            Set(ByVal value As CellStyleCollection)
-                styleList = value
-            End Set
         End Property
 
         Default Public Shadows Property Item(ByVal row As Integer, ByVal col As Integer) As Object
