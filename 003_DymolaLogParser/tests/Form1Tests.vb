@@ -23,7 +23,8 @@ Public Class Form1Tests
     End Sub
 
     ' Runs act on the first open form that fits, once it is shown by a modal call made after this.
-    Private Shared Sub WhenShown(ByVal fits As Func(Of Form, Boolean), ByVal act As Action(Of Form))
+    ' Returns the polling timer, which stops itself when it finds the form.
+    Private Shared Function WhenShown(ByVal fits As Func(Of Form, Boolean), ByVal act As Action(Of Form)) As Timer
         Dim poll As New Timer With {.Interval = 50}
         AddHandler poll.Tick, Sub()
                                   Dim found As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(fits)
@@ -33,7 +34,8 @@ Public Class Form1Tests
                                   End If
                               End Sub
         poll.Start()
-    End Sub
+        Return poll
+    End Function
 
     ' Loads the lines as a user does: Load Log File, then the file's path in the Open dialog.
     Private Sub LoadLog(ByVal ParamArray lines() As String)
@@ -59,12 +61,14 @@ Public Class Form1Tests
     ' The text of the message box that the double-click opens, or Nothing when none opens.
     Private Shared Function MessageOf(ByVal grid As C1FlexGrid, ByVal row As Integer, ByVal col As Integer) As String
         Dim shown As String = Nothing
-        WhenShown(Function(f) f.Text = "Iteration variables",
-                  Sub(box)
-                      shown = CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
-                      box.Close()
-                  End Sub)
+        Dim poll As Timer = WhenShown(Function(f) f.Text = "Iteration variables",
+                                      Sub(box)
+                                          shown = CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
+                                          box.Close()
+                                      End Sub)
         DoubleClickCell(grid, row, col)
+        ' When no box opened, the timer must not outlive this call and catch a later one.
+        poll.Dispose()
         Return shown
     End Function
 
