@@ -561,7 +561,7 @@ internal partial class Module1
     public unsafe static extern int RegCreateKeyExA(HKEY__* key, sbyte* subKey, uint reserved, sbyte* className, uint options, uint access, _SECURITY_ATTRIBUTES* security, HKEY__** result, uint* disposition);
 
     [SuppressUnmanagedCodeSecurity]
-    [DllImport("KERNEL32.dll", CallingConvention = CallingConvention.StdCall, SetLastError = true)]
+    [DllImport("SHLWAPI.dll", CallingConvention = CallingConvention.StdCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     public unsafe static extern int SHDeleteKeyA(HKEY__* key, sbyte* subKey);
 
@@ -3097,7 +3097,13 @@ internal partial class Module1
 
     internal unsafe static Native.ItemMap.iterator* FindInMap(Native.ItemMap* self, Native.ItemMap.iterator* iterator, Native.ValueBlock* _Keyval)
     {
-        ConstructMapIterator(iterator, LowerBound(self, _Keyval), self);
+        Native.MapNodes._Node* node = LowerBound(self, _Keyval);
+        // A lower bound with a larger key means the key is absent, so the search gives end.
+        if (*IsNil(node) == 0 && CompareKeys((Native.KeyCompare*)((nint)self + 8), _Keyval, NodeKey(node)))
+        {
+            node = (Native.MapNodes._Node*)(*(int*)((nint)self + 24));
+        }
+        ConstructMapIterator(iterator, node, self);
         Native.ItemMap.iterator* result = iterator;
         return result;
     }
