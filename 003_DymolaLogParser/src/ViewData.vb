@@ -26,7 +26,7 @@ Public Class ViewData
             End If
             i += 1
         Next
-        MyBase.ShowDialog()
+        Return MyBase.ShowDialog()
     End Function
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click

@@ -76,9 +76,9 @@ Public Class Form1
                 idx = line.IndexOf("  Variable")
                 If idx = 0 Then
                     eidx = line.IndexOf("at time")
-                    ' Column 11 is just past "  Variable " (2 + 8 + 1). eidx + 8 skips "at time ",
-                    ' and CDbl parses with the current culture.
-                    eventList.Add(line.Substring(11, eidx - 11).Trim, CDbl(line.Substring(eidx + 8).Trim))
+                    ' Column 11 is just past "  Variable " (2 + 8 + 1). eidx + 8 skips "at time ".
+                    ' The log writes times with a dot, whatever the machine's culture.
+                    eventList.Add(line.Substring(11, eidx - 11).Trim, Double.Parse(line.Substring(eidx + 8).Trim, Globalization.CultureInfo.InvariantCulture))
                 Else
                     idx = line.IndexOf("Solving nonlinear system")
                     If idx = 0 Then
@@ -93,7 +93,7 @@ Public Class Form1
                         idx = line.IndexOf("during event at Time")
                         If idx > -1 Then
                             idx = line.IndexOf(":")
-                            Dim t As Double = CDbl(line.Substring(idx + 2))
+                            Dim t As Double = Double.Parse(line.Substring(idx + 2), Globalization.CultureInfo.InvariantCulture)
                             ' Every item still flagged gets this time once. Clearing the flag
                             ' keeps later time lines from adding to it again.
                             For Each evItem In eventList
@@ -109,7 +109,7 @@ Public Class Form1
                             eidx = line.IndexOf("iteratively at Time")
                             If eidx >= 0 Then
                                 eidx = line.IndexOf("=")
-                                Dim t As Double = CDbl(Mid(line, eidx + 2))
+                                Dim t As Double = Double.Parse(Mid(line, eidx + 2), Globalization.CultureInfo.InvariantCulture)
                                 ' Only an exact zero time sends the system to the t=0 list.
                                 If (t = 0) Then
                                     x0 = True

@@ -192,6 +192,14 @@ Public Class Form1Tests
         Assert.Equal({"a > 1|2"}, RowsOf(form.viewEvents_x0))
         Assert.Equal({"b|1"}, RowsOf(form.C1FlexGrid1))
         Assert.Equal({"6", Nothing, Nothing, Nothing, Nothing, Nothing}, TimesShownFor(1)(0))
+
+        ' The log's dot times read the same where the culture writes a comma.
+        Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
+        LoadLog("Expression a became true", "during event at Time : 0.0001", "  Variable x became true at time 3.5")
+
+        Assert.Equal({"a|1"}, RowsOf(form.viewEvents_x0))
+        Assert.Equal({"x became true|1"}, RowsOf(form.C1FlexGrid1))
+        Assert.Equal("3,5", TimesShownFor(1)(0)(0))
     End Sub
 
     <Fact>
