@@ -2,6 +2,7 @@ using System;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using System.Threading;
+using StandardLibrary;
 
 internal partial class Module1
 {
@@ -192,9 +193,9 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static Native.ValueBlock* AllocateBlockArray(uint _Count, int hint)
+    internal unsafe static BasicString* AllocateBlockArray(uint _Count, int hint)
     {
-        Native.ValueBlock* result = (Native.ValueBlock*)@new(_Count * 28u);
+        BasicString* result = (BasicString*)@new(_Count * 28u);
         return result;
     }
 
@@ -245,7 +246,7 @@ internal partial class Module1
         IntPtr ansi = Marshal.StringToHGlobalAnsi(text);
         Native.logic_error* error = (Native.logic_error*)@new(40u);
         ConstructException((Native.exception*)error);
-        ConstructBlock((Native.ValueBlock*)((nint)error + 12), (sbyte*)ansi.ToPointer());
+        ConstructBlock((BasicString*)((nint)error + 12), (sbyte*)ansi.ToPointer());
         Marshal.FreeHGlobal(ansi);
         fixed (_s__ThrowInfo* info = &lengthErrorThrowInfo)
         {
@@ -256,9 +257,9 @@ internal partial class Module1
     /// <summary>
     /// Copy-constructs a block in place at _Ptr, which holds no block yet.
     /// </summary>
-    internal unsafe static void ConstructBlockCopy(Native.ValueBlock* _Ptr, Native.ValueBlock* _Val)
+    internal unsafe static void ConstructBlockCopy(BasicString* _Ptr, BasicString* _Val)
     {
-        Native.ValueBlock* ptr = (Native.ValueBlock*)@new(28u, _Ptr);
+        BasicString* ptr = (BasicString*)@new(28u, _Ptr);
         if (ptr != null)
         {
             ConstructBlock(ptr, _Val);
@@ -274,7 +275,7 @@ internal partial class Module1
         APIDymosim.VariableDescription* ptr = (APIDymosim.VariableDescription*)@new(40u, _Ptr);
         if (ptr != null)
         {
-            ConstructBlock((Native.ValueBlock*)ptr, (Native.ValueBlock*)_Val);
+            ConstructBlock((BasicString*)ptr, (BasicString*)_Val);
             *(int*)((nint)ptr + 28) = *(int*)((nint)_Val + 28);
             *(int*)((nint)ptr + 32) = *(int*)((nint)_Val + 32);
             *(int*)((nint)ptr + 36) = *(int*)((nint)_Val + 36);
@@ -284,28 +285,28 @@ internal partial class Module1
     /// <summary>
     /// Constructs _Count copies of _Val in the raw storage from _Ptr on, 28 bytes apart.
     /// </summary>
-    internal unsafe static void FillBlocksUnchecked(Native.ValueBlock* _Ptr, uint _Count, Native.ValueBlock* _Val, Native.ValueSpan* _Al)
+    internal unsafe static void FillBlocksUnchecked(BasicString* _Ptr, uint _Count, BasicString* _Val, Native.ValueSpan* _Al)
     {
         while (_Count > 0)
         {
             ConstructBlockAt(_Al, _Ptr, _Val);
             _Count -= 1;
-            _Ptr = (Native.ValueBlock*)((nint)_Ptr + 28);
+            _Ptr = (BasicString*)((nint)_Ptr + 28);
         }
     }
 
     /// <summary>
     /// Copy-constructs the range into raw storage at _Dest and returns the end of the copies.
     /// </summary>
-    internal unsafe static Native.ValueBlock* CopyBlocksUnchecked(Native.ValueBlock* _First, Native.ValueBlock* _Last, Native.ValueBlock* _Dest, Native.ValueSpan* _Al)
+    internal unsafe static BasicString* CopyBlocksUnchecked(BasicString* _First, BasicString* _Last, BasicString* _Dest, Native.ValueSpan* _Al)
     {
         while ((nint)_First != (nint)_Last)
         {
             ConstructBlockAt(_Al, _Dest, _First);
-            _Dest = (Native.ValueBlock*)((nint)_Dest + 28);
-            _First = (Native.ValueBlock*)((nint)_First + 28);
+            _Dest = (BasicString*)((nint)_Dest + 28);
+            _First = (BasicString*)((nint)_First + 28);
         }
-        Native.ValueBlock* result = _Dest;
+        BasicString* result = _Dest;
         return result;
     }
 
@@ -388,7 +389,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void DestroyMapEntry(Native.MapEntry* self)
     {
-        DestroyBlock((Native.ValueBlock*)self);
+        DestroyBlock((BasicString*)self);
         DestroyItemAttributes((COPCServer.ITEM_ATTRIBUTES*)((nint)self + 28));
     }
 
@@ -408,7 +409,7 @@ internal partial class Module1
     internal unsafe static void DestroyItem(CItem* self)
     {
         ClearVariant((_variant_t*)((nint)self + 8));
-        DestroyBlock((Native.ValueBlock*)((nint)self + 48));
+        DestroyBlock((BasicString*)((nint)self + 48));
     }
 
     /// <summary>
@@ -435,7 +436,7 @@ internal partial class Module1
 
     internal unsafe static void DestroyItemNode(CItemNode* self)
     {
-        DestroyBlock((Native.ValueBlock*)((nint)self + 28));
+        DestroyBlock((BasicString*)((nint)self + 28));
     }
 
     /// <summary>
@@ -501,7 +502,7 @@ internal partial class Module1
         *(int*)((nint)node + 16) = 0;
         *(int*)((nint)node + 20) = 0;
         *(int*)((nint)node + 24) = 0;
-        ConstructBlock((Native.ValueBlock*)((nint)node + 28), pszName);
+        ConstructBlock((BasicString*)((nint)node + 28), pszName);
         return node;
     }
 
@@ -544,7 +545,7 @@ internal partial class Module1
         while (node != null)
         {
             sbyte* dot = strchr(part, 46);
-            Native.ValueBlock name;
+            BasicString name;
             if (dot != null)
             {
                 ConstructBlockRange(&name, part, dot);
@@ -588,7 +589,7 @@ internal partial class Module1
         {
             if (GetChildNode(tree, node) == null)
             {
-                ConstructBlock((Native.ValueBlock*)(*(int*)((nint)names + 16)), (Native.ValueBlock*)((nint)node + 28));
+                ConstructBlock((BasicString*)(*(int*)((nint)names + 16)), (BasicString*)((nint)node + 28));
                 *(int*)((nint)names + 16) = *(int*)((nint)names + 16) + 28;
             }
         }

@@ -5,6 +5,7 @@ using System.Runtime.ConstrainedExecution;
 using System.Runtime.InteropServices;
 using System.Security;
 using System.Threading;
+using StandardLibrary;
 
 internal partial class Module1
 {
@@ -115,17 +116,17 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern Native.ValueBlock* ConstructBlock(Native.ValueBlock* self, Native.ValueBlock* _Right);
+    public unsafe static extern BasicString* ConstructBlock(BasicString* self, BasicString* _Right);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern void DestroyBlock(Native.ValueBlock* self);
+    public unsafe static extern void DestroyBlock(BasicString* self);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern sbyte* BlockText(Native.ValueBlock* self);
+    public unsafe static extern sbyte* BlockText(BasicString* self);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("msvcrt140d.dll", CallingConvention = CallingConvention.Cdecl, SetLastError = true)]
@@ -204,7 +205,7 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern Native.ValueBlock* ConstructBlock(Native.ValueBlock* self, sbyte* _Ptr);
+    public unsafe static extern BasicString* ConstructBlock(BasicString* self, sbyte* _Ptr);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("KERNEL32.dll", CallingConvention = CallingConvention.StdCall, SetLastError = true)]
@@ -253,12 +254,12 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern Native.ValueBlock* AssignBlock(Native.ValueBlock* self, sbyte* _Ptr);
+    public unsafe static extern BasicString* AssignBlock(BasicString* self, sbyte* _Ptr);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern Native.ValueBlock* AppendBlock(Native.ValueBlock* self, sbyte* _Ptr);
+    public unsafe static extern BasicString* AppendBlock(BasicString* self, sbyte* _Ptr);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.Cdecl, SetLastError = true)]
@@ -329,28 +330,28 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern Native.ValueBlock* ConstructBlock(Native.ValueBlock* self);
+    public unsafe static extern BasicString* ConstructBlock(BasicString* self);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern Native.ValueBlock* AssignBlock(Native.ValueBlock* self, Native.ValueBlock* _Ptr);
+    public unsafe static extern BasicString* AssignBlock(BasicString* self, BasicString* _Ptr);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern void TidyBlock(Native.ValueBlock* self);
+    public unsafe static extern void TidyBlock(BasicString* self);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [return: MarshalAs(UnmanagedType.U1)]
-    public unsafe static extern bool IsBlockEmpty(Native.ValueBlock* self);
+    public unsafe static extern bool IsBlockEmpty(BasicString* self);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern void SwapBlock(Native.ValueBlock* self, Native.ValueBlock* other);
+    public unsafe static extern void SwapBlock(BasicString* self, BasicString* other);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
@@ -390,27 +391,27 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern Native.ValueBlock* AppendBlock(Native.ValueBlock* self, Native.ValueBlock* other);
+    public unsafe static extern BasicString* AppendBlock(BasicString* self, BasicString* other);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern Native.ValueBlock* ConstructBlockRange(Native.ValueBlock* self, sbyte* _Ptr, sbyte* _Tmp);
+    public unsafe static extern BasicString* ConstructBlockRange(BasicString* self, sbyte* _Ptr, sbyte* _Tmp);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern uint FindInBlock(Native.ValueBlock* self, sbyte* text, uint offset);
+    public unsafe static extern uint FindInBlock(BasicString* self, sbyte* text, uint offset);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern Native.ValueBlock* AssignBlockPart(Native.ValueBlock* self, Native.ValueBlock* other, uint off, uint count);
+    public unsafe static extern BasicString* AssignBlockPart(BasicString* self, BasicString* other, uint off, uint count);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern int CompareBlock(Native.ValueBlock* self, sbyte* _Ptr);
+    public unsafe static extern int CompareBlock(BasicString* self, sbyte* _Ptr);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("msvcrt140d.dll", CallingConvention = CallingConvention.Cdecl, SetLastError = true)]
@@ -425,7 +426,7 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.Cdecl, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern Native.ValueBlock* ConcatBlock(Native.ValueBlock* result, Native.ValueBlock* left, Native.ValueBlock* right);
+    public unsafe static extern BasicString* ConcatBlock(BasicString* result, BasicString* left, BasicString* right);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("KERNEL32.dll", CallingConvention = CallingConvention.StdCall, SetLastError = true)]
@@ -488,12 +489,12 @@ internal partial class Module1
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.Cdecl, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [return: MarshalAs(UnmanagedType.U1)]
-    public unsafe static extern bool BlockLess(Native.ValueBlock* left, Native.ValueBlock* right);
+    public unsafe static extern bool BlockLess(BasicString* left, BasicString* right);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern uint BlockLength(Native.ValueBlock* self);
+    public unsafe static extern uint BlockLength(BasicString* self);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("ADVAPI32.dll", CallingConvention = CallingConvention.StdCall, SetLastError = true)]
@@ -548,7 +549,7 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.Cdecl, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern Native.ValueBlock* ConcatBlock(Native.ValueBlock* result, Native.ValueBlock* left, sbyte* right);
+    public unsafe static extern BasicString* ConcatBlock(BasicString* result, BasicString* left, sbyte* right);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("KERNEL32.dll", CallingConvention = CallingConvention.StdCall, SetLastError = true)]
@@ -966,7 +967,7 @@ internal partial class Module1
     internal unsafe static sbyte* LogicErrorText(Native.logic_error* self)
     {
         // The message text of a logic_error is the string block stored 12 bytes into the object.
-        sbyte* result = BlockText((Native.ValueBlock*)((nint)self + 12));
+        sbyte* result = BlockText((BasicString*)((nint)self + 12));
         return result;
     }
 
@@ -1749,7 +1750,7 @@ internal partial class Module1
 
     internal unsafe static sbyte* GetItemId(CItem* self)
     {
-        sbyte* result = BlockText((Native.ValueBlock*)((nint)self + 48));
+        sbyte* result = BlockText((BasicString*)((nint)self + 48));
         return result;
     }
 
@@ -2286,7 +2287,7 @@ internal partial class Module1
 
     internal unsafe static Native.BlockIterator* BlocksBegin(Native.BlockVector* self, Native.BlockIterator* iterator)
     {
-        ConstructBlockIterator(iterator, (Native.ValueBlock*)(*(int*)((nint)self + 12)), (Native._Container_base_aux*)self);
+        ConstructBlockIterator(iterator, (BasicString*)(*(int*)((nint)self + 12)), (Native._Container_base_aux*)self);
         Native.BlockIterator* result = iterator;
         return result;
     }
@@ -2323,7 +2324,7 @@ internal partial class Module1
 
     internal unsafe static Native.BlockIterator* BlocksEnd(Native.BlockVector* self, Native.BlockIterator* iterator)
     {
-        ConstructBlockIterator(iterator, (Native.ValueBlock*)(*(int*)((nint)self + 16)), (Native._Container_base_aux*)self);
+        ConstructBlockIterator(iterator, (BasicString*)(*(int*)((nint)self + 16)), (Native._Container_base_aux*)self);
         Native.BlockIterator* result = iterator;
         return result;
     }
@@ -2362,7 +2363,7 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static void DestroyBlockRange(Native.BlockVector* self, Native.ValueBlock* _First, Native.ValueBlock* _Last)
+    internal unsafe static void DestroyBlockRange(Native.BlockVector* self, BasicString* _First, BasicString* _Last)
     {
         DestroyBlocks(_First, _Last, (Native.ValueSpan*)((nint)self + 8), BlockPointerCategory(&_First, &_Last));
     }
@@ -2371,41 +2372,41 @@ internal partial class Module1
     {
         if (*(int*)((nint)self + 12) != 0)
         {
-            DestroyBlockRange(self, (Native.ValueBlock*)(*(int*)((nint)self + 12)), (Native.ValueBlock*)(*(int*)((nint)self + 16)));
-            DeallocateBlocks((Native.ValueSpan*)((nint)self + 8), (Native.ValueBlock*)(*(int*)((nint)self + 12)), (uint)((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) / 28));
+            DestroyBlockRange(self, (BasicString*)(*(int*)((nint)self + 12)), (BasicString*)(*(int*)((nint)self + 16)));
+            DeallocateBlocks((Native.ValueSpan*)((nint)self + 8), (BasicString*)(*(int*)((nint)self + 12)), (uint)((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) / 28));
         }
         *(int*)((nint)self + 12) = 0;
         *(int*)((nint)self + 16) = 0;
         *(int*)((nint)self + 20) = 0;
     }
 
-    internal unsafe static Native.ValueBlock* FillBlocks(Native.BlockVector* self, Native.ValueBlock* _Ptr, uint _Count, Native.ValueBlock* _Val)
+    internal unsafe static BasicString* FillBlocks(Native.BlockVector* self, BasicString* _Ptr, uint _Count, BasicString* _Val)
     {
         FillBlocksUnchecked(_Ptr, _Count, _Val, (Native.ValueSpan*)((nint)self + 8));
-        Native.ValueBlock* result = (Native.ValueBlock*)((nint)_Ptr + (int)(_Count * 28u));
+        BasicString* result = (BasicString*)((nint)_Ptr + (int)(_Count * 28u));
         return result;
     }
 
-    internal unsafe static Native.BlockIterator* ConstructBlockIterator(Native.BlockIterator* self, Native.ValueBlock* _Ptr, Native._Container_base_aux* _Pvector)
+    internal unsafe static Native.BlockIterator* ConstructBlockIterator(Native.BlockIterator* self, BasicString* _Ptr, Native._Container_base_aux* _Pvector)
     {
         ConstructBlockConstIterator((Native.BlockConstIterator*)self, _Ptr, _Pvector);
         return self;
     }
 
-    internal unsafe static Native.ValueBlock* DerefBlockIterator(Native.BlockIterator* self)
+    internal unsafe static BasicString* DerefBlockIterator(Native.BlockIterator* self)
     {
-        Native.ValueBlock* result = DerefBlockConstIterator((Native.BlockConstIterator*)self);
+        BasicString* result = DerefBlockConstIterator((Native.BlockConstIterator*)self);
         return result;
     }
 
-    internal unsafe static void DeallocateBlocks(Native.ValueSpan* self, Native.ValueBlock* _Ptr, uint count)
+    internal unsafe static void DeallocateBlocks(Native.ValueSpan* self, BasicString* _Ptr, uint count)
     {
         delete((void*)_Ptr);
     }
 
-    internal unsafe static Native.ValueBlock* AllocateBlockStorage(Native.ValueSpan* self, uint _Count)
+    internal unsafe static BasicString* AllocateBlockStorage(Native.ValueSpan* self, uint _Count)
     {
-        Native.ValueBlock* result = AllocateBlockArray(_Count, 0);
+        BasicString* result = AllocateBlockArray(_Count, 0);
         return result;
     }
 
@@ -2415,7 +2416,7 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static Native.BlockConstIterator* ConstructBlockConstIterator(Native.BlockConstIterator* self, Native.ValueBlock* _Ptr, Native._Container_base_aux* _Pvector)
+    internal unsafe static Native.BlockConstIterator* ConstructBlockConstIterator(Native.BlockConstIterator* self, BasicString* _Ptr, Native._Container_base_aux* _Pvector)
     {
         ConstructBlockIteratorBase((Native.BlockIteratorBase*)self);
         if (_Pvector == null || (uint)(*(int*)((nint)_Pvector + 12)) > (nuint)_Ptr || (nuint)_Ptr > (uint)(*(int*)((nint)_Pvector + 16)))
@@ -2427,7 +2428,7 @@ internal partial class Module1
         return self;
     }
 
-    internal unsafe static Native.ValueBlock* DerefBlockConstIterator(Native.BlockConstIterator* self)
+    internal unsafe static BasicString* DerefBlockConstIterator(Native.BlockConstIterator* self)
     {
         if (!HasContainer((Native._Iterator_base_aux*)self))
         {
@@ -2437,7 +2438,7 @@ internal partial class Module1
         {
             _invalid_parameter_noinfo();
         }
-        Native.ValueBlock* result = (Native.ValueBlock*)(*(int*)((nint)self + 4));
+        BasicString* result = (BasicString*)(*(int*)((nint)self + 4));
         return result;
     }
 
@@ -2513,9 +2514,9 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static Native.ValueBlock* CopyBlocks(Native.BlockVector* self, Native.ValueBlock* _First, Native.ValueBlock* _Last, Native.ValueBlock* _Ptr)
+    internal unsafe static BasicString* CopyBlocks(Native.BlockVector* self, BasicString* _First, BasicString* _Last, BasicString* _Ptr)
     {
-        Native.ValueBlock* result = CopyBlocksUnchecked(_First, _Last, _Ptr, (Native.ValueSpan*)((nint)self + 8));
+        BasicString* result = CopyBlocksUnchecked(_First, _Last, _Ptr, (Native.ValueSpan*)((nint)self + 8));
         return result;
     }
 
@@ -2524,19 +2525,19 @@ internal partial class Module1
         return self;
     }
 
-    internal unsafe static Native.ValueBlock* UncheckedBlockPointer(Native.ValueBlock** _It)
+    internal unsafe static BasicString* UncheckedBlockPointer(BasicString** _It)
     {
-        Native.ValueBlock* result = UncheckedBlockPointer(_It, default(Native._Unchanged_checked_iterator_base_type_tag));
+        BasicString* result = UncheckedBlockPointer(_It, default(Native._Unchanged_checked_iterator_base_type_tag));
         return result;
     }
 
-    internal unsafe static Native.random_access_iterator_tag* BlockIteratorCategory(Native.random_access_iterator_tag* self, Native.ValueBlock** first, Native.ValueBlock** last)
+    internal unsafe static Native.random_access_iterator_tag* BlockIteratorCategory(Native.random_access_iterator_tag* self, BasicString** first, BasicString** last)
     {
         Native.random_access_iterator_tag* result = self;
         return result;
     }
 
-    internal unsafe static Native._Nonscalar_ptr_iterator_tag BlockPointerCategory(Native.ValueBlock** first, Native.ValueBlock** last)
+    internal unsafe static Native._Nonscalar_ptr_iterator_tag BlockPointerCategory(BasicString** first, BasicString** last)
     {
         return default(Native._Nonscalar_ptr_iterator_tag);
     }
@@ -2545,54 +2546,54 @@ internal partial class Module1
     /// Blocks own storage, so each one is destroyed in turn, 28 bytes apart. Unlike the pointer
     /// vectors, this step does real work.
     /// </summary>
-    internal unsafe static void DestroyBlocks(Native.ValueBlock* _First, Native.ValueBlock* _Last, Native.ValueSpan* _Al, Native._Nonscalar_ptr_iterator_tag pointerTag)
+    internal unsafe static void DestroyBlocks(BasicString* _First, BasicString* _Last, Native.ValueSpan* _Al, Native._Nonscalar_ptr_iterator_tag pointerTag)
     {
         while ((nint)_First != (nint)_Last)
         {
             DestroyBlockAt(_Al, _First);
-            _First = (Native.ValueBlock*)((nint)_First + 28);
+            _First = (BasicString*)((nint)_First + 28);
         }
     }
 
-    internal unsafe static void FillBlockRange(Native.ValueBlock* _First, Native.ValueBlock* _Last, Native.ValueBlock* _Val)
+    internal unsafe static void FillBlockRange(BasicString* _First, BasicString* _Last, BasicString* _Val)
     {
         while ((nint)_First != (nint)_Last)
         {
             AssignBlock(_First, _Val);
-            _First = (Native.ValueBlock*)((nint)_First + 28);
+            _First = (BasicString*)((nint)_First + 28);
         }
     }
 
-    internal unsafe static Native._Swap_move_tag BlockMoveCategory(Native.ValueBlock** first)
+    internal unsafe static Native._Swap_move_tag BlockMoveCategory(BasicString** first)
     {
         return default(Native._Swap_move_tag);
     }
 
-    internal unsafe static void ConstructBlockAt(Native.ValueSpan* self, Native.ValueBlock* _Ptr, Native.ValueBlock* _Val)
+    internal unsafe static void ConstructBlockAt(Native.ValueSpan* self, BasicString* _Ptr, BasicString* _Val)
     {
         ConstructBlockCopy(_Ptr, _Val);
     }
 
-    internal unsafe static void DestroyBlockAt(Native.ValueSpan* self, Native.ValueBlock* _Ptr)
+    internal unsafe static void DestroyBlockAt(Native.ValueSpan* self, BasicString* _Ptr)
     {
         DestroyBlockObject(_Ptr);
     }
 
-    internal unsafe static Native.ValueBlock* UncheckedBlockPointer(Native.ValueBlock** _It, Native._Unchanged_checked_iterator_base_type_tag checkedTag)
+    internal unsafe static BasicString* UncheckedBlockPointer(BasicString** _It, Native._Unchanged_checked_iterator_base_type_tag checkedTag)
     {
-        Native.ValueBlock* result = (Native.ValueBlock*)(*(int*)_It);
+        BasicString* result = (BasicString*)(*(int*)_It);
         return result;
     }
 
-    internal unsafe static Native.ValueBlock* CopyBlocksForward(Native.ValueBlock* _First, Native.ValueBlock* _Last, Native.ValueBlock* _Dest, Native.forward_iterator_tag iteratorTag, Native._Nonscalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
+    internal unsafe static BasicString* CopyBlocksForward(BasicString* _First, BasicString* _Last, BasicString* _Dest, Native.forward_iterator_tag iteratorTag, Native._Nonscalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
         while ((nint)_First != (nint)_Last)
         {
             AssignBlock(_Dest, _First);
-            _Dest = (Native.ValueBlock*)((nint)_Dest + 28);
-            _First = (Native.ValueBlock*)((nint)_First + 28);
+            _Dest = (BasicString*)((nint)_Dest + 28);
+            _First = (BasicString*)((nint)_First + 28);
         }
-        Native.ValueBlock* result = _Dest;
+        BasicString* result = _Dest;
         return result;
     }
 
@@ -2600,19 +2601,19 @@ internal partial class Module1
     /// Works from the back, swapping instead of copying, so a range moved toward higher addresses
     /// never overwrites a block before it is read. Returns the new start of the moved range.
     /// </summary>
-    internal unsafe static Native.ValueBlock* MoveBlocksBackward(Native.ValueBlock* _First, Native.ValueBlock* _Last, Native.ValueBlock* _Dest, Native.forward_iterator_tag iteratorTag, Native._Swap_move_tag moveTag, Native._Range_checked_iterator_tag checkedTag)
+    internal unsafe static BasicString* MoveBlocksBackward(BasicString* _First, BasicString* _Last, BasicString* _Dest, Native.forward_iterator_tag iteratorTag, Native._Swap_move_tag moveTag, Native._Range_checked_iterator_tag checkedTag)
     {
         while ((nint)_First != (nint)_Last)
         {
-            _Last = (Native.ValueBlock*)((nint)_Last - 28);
-            _Dest = (Native.ValueBlock*)((nint)_Dest - 28);
+            _Last = (BasicString*)((nint)_Last - 28);
+            _Dest = (BasicString*)((nint)_Dest - 28);
             SwapBlocks(_Dest, _Last);
         }
-        Native.ValueBlock* result = _Dest;
+        BasicString* result = _Dest;
         return result;
     }
 
-    internal unsafe static void DestroyBlockObject(Native.ValueBlock* _Ptr)
+    internal unsafe static void DestroyBlockObject(BasicString* _Ptr)
     {
         DeleteBlock(_Ptr, 0u);
     }
@@ -2621,7 +2622,7 @@ internal partial class Module1
     /// Bit 1 of flags frees the memory after destroying the block. The in-place destroy paths pass
     /// 0.
     /// </summary>
-    internal unsafe static void* DeleteBlock(Native.ValueBlock* self, uint flags)
+    internal unsafe static void* DeleteBlock(BasicString* self, uint flags)
     {
         DestroyBlock(self);
         if ((flags & 1) != 0)
@@ -2632,12 +2633,12 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static void SwapBlocks(Native.ValueBlock* _Left, Native.ValueBlock* _Right)
+    internal unsafe static void SwapBlocks(BasicString* _Left, BasicString* _Right)
     {
         SwapBlockValues(_Left, _Right);
     }
 
-    internal unsafe static void SwapBlockValues(Native.ValueBlock* _Left, Native.ValueBlock* _Right)
+    internal unsafe static void SwapBlockValues(BasicString* _Left, BasicString* _Right)
     {
         SwapBlock(_Left, _Right);
     }
@@ -2790,7 +2791,7 @@ internal partial class Module1
     internal unsafe static CItemNode* CopyItemNode(CItemNode* self, CItemNode* other)
     {
         *(int*)((nint)self + 4) = *(int*)((nint)other + 4);
-        AssignBlock((Native.ValueBlock*)((nint)self + 28), (Native.ValueBlock*)((nint)other + 28));
+        AssignBlock((BasicString*)((nint)self + 28), (BasicString*)((nint)other + 28));
         *(int*)((nint)self + 8) = *(int*)((nint)other + 8);
         *(int*)((nint)self + 12) = *(int*)((nint)other + 12);
         *(int*)((nint)self + 16) = *(int*)((nint)other + 16);
@@ -2944,7 +2945,7 @@ internal partial class Module1
         CItemNode* ptr3 = ptr;
         while (ptr3 != null)
         {
-            if (CompareBlock((Native.ValueBlock*)((nint)ptr3 + 28), pszNodeName) == 0)
+            if (CompareBlock((BasicString*)((nint)ptr3 + 28), pszNodeName) == 0)
             {
                 return ptr3;
             }
@@ -2952,7 +2953,7 @@ internal partial class Module1
         }
         for (ptr3 = (CItemNode*)(*(int*)((nint)ptr + 16)); ptr3 != null; ptr3 = (CItemNode*)(*(int*)((nint)ptr3 + 16)))
         {
-            if (CompareBlock((Native.ValueBlock*)((nint)ptr3 + 28), pszNodeName) == 0)
+            if (CompareBlock((BasicString*)((nint)ptr3 + 28), pszNodeName) == 0)
             {
                 return ptr3;
             }
@@ -2998,7 +2999,7 @@ internal partial class Module1
         }
     }
 
-    internal unsafe static Native.ValueBlock* BlockAt(Native.BlockVector* self, uint _Pos)
+    internal unsafe static BasicString* BlockAt(Native.BlockVector* self, uint _Pos)
     {
         // Out-of-range positions are reported. The element address is first plus position times
         // 28.
@@ -3006,7 +3007,7 @@ internal partial class Module1
         {
             _invalid_parameter_noinfo();
         }
-        Native.ValueBlock* result = (Native.ValueBlock*)(*(int*)((nint)self + 12) + (int)(_Pos * 28u));
+        BasicString* result = (BasicString*)(*(int*)((nint)self + 12) + (int)(_Pos * 28u));
         return result;
     }
 
@@ -3081,9 +3082,9 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static Native.ValueBlock* NodeKey(Native.MapNodes._Node* _Pnode)
+    internal unsafe static BasicString* NodeKey(Native.MapNodes._Node* _Pnode)
     {
-        Native.ValueBlock* result = EntryKey(NodeValue(_Pnode));
+        BasicString* result = EntryKey(NodeValue(_Pnode));
         return result;
     }
 
@@ -3095,7 +3096,7 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static Native.ItemMap.iterator* FindInMap(Native.ItemMap* self, Native.ItemMap.iterator* iterator, Native.ValueBlock* _Keyval)
+    internal unsafe static Native.ItemMap.iterator* FindInMap(Native.ItemMap* self, Native.ItemMap.iterator* iterator, BasicString* _Keyval)
     {
         Native.MapNodes._Node* node = LowerBound(self, _Keyval);
         // A lower bound with a larger key means the key is absent, so the search gives end.
@@ -3109,7 +3110,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal unsafe static bool CompareKeys(Native.KeyCompare* self, Native.ValueBlock* _Left, Native.ValueBlock* _Right)
+    internal unsafe static bool CompareKeys(Native.KeyCompare* self, BasicString* _Left, BasicString* _Right)
     {
         bool result = BlockLess(_Left, _Right);
         return result;
@@ -3132,7 +3133,7 @@ internal partial class Module1
     /// the search right; any other node becomes the candidate and the search goes left. When no key
     /// qualifies, the head (end) is returned.
     /// </summary>
-    internal unsafe static Native.MapNodes._Node* LowerBound(Native.ItemMap* self, Native.ValueBlock* _Keyval)
+    internal unsafe static Native.MapNodes._Node* LowerBound(Native.ItemMap* self, BasicString* _Keyval)
     {
         Native.MapNodes._Node* num = (Native.MapNodes._Node*)(*(int*)RootOf(self));
         Native.MapNodes._Node* num2 = (Native.MapNodes._Node*)(*(int*)((nint)self + 24));
@@ -3151,9 +3152,9 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static Native.ValueBlock* EntryKey(Native.MapEntry* _Val)
+    internal unsafe static BasicString* EntryKey(Native.MapEntry* _Val)
     {
-        Native.ValueBlock* result = (Native.ValueBlock*)_Val;
+        BasicString* result = (BasicString*)_Val;
         return result;
     }
 
@@ -3372,20 +3373,20 @@ internal partial class Module1
 
     internal unsafe static COPCServer.ITEM_ATTRIBUTES* ConstructItemAttributes(COPCServer.ITEM_ATTRIBUTES* self)
     {
-        ConstructBlock((Native.ValueBlock*)((nint)self + 8));
+        ConstructBlock((BasicString*)((nint)self + 8));
         return self;
     }
 
     internal unsafe static void DestroyItemAttributes(COPCServer.ITEM_ATTRIBUTES* self)
     {
-        DestroyBlock((Native.ValueBlock*)((nint)self + 8));
+        DestroyBlock((BasicString*)((nint)self + 8));
     }
 
     internal unsafe static COPCServer.ITEM_ATTRIBUTES* AssignItemAttributes(COPCServer.ITEM_ATTRIBUTES* self, COPCServer.ITEM_ATTRIBUTES* other)
     {
         *(ushort*)self = *(ushort*)other;
         *(int*)((nint)self + 4) = *(int*)((nint)other + 4);
-        AssignBlock((Native.ValueBlock*)((nint)self + 8), (Native.ValueBlock*)((nint)other + 8));
+        AssignBlock((BasicString*)((nint)self + 8), (BasicString*)((nint)other + 8));
         COPCServer.ITEM_ATTRIBUTES* result = self;
         return result;
     }
@@ -3602,7 +3603,7 @@ internal partial class Module1
     {
         *(ushort*)self = *(ushort*)other;
         *(int*)((nint)self + 4) = *(int*)((nint)other + 4);
-        ConstructBlock((Native.ValueBlock*)((nint)self + 8), (Native.ValueBlock*)((nint)other + 8));
+        ConstructBlock((BasicString*)((nint)self + 8), (BasicString*)((nint)other + 8));
         return self;
     }
 
@@ -4036,7 +4037,7 @@ internal partial class Module1
 
     internal unsafe static void DestroyVariable(APIDymosim.VariableDescription* self)
     {
-        DestroyBlock((Native.ValueBlock*)self);
+        DestroyBlock((BasicString*)self);
     }
 
     internal unsafe static void ConstructVariableAt(Native.ValueNode* self, APIDymosim.VariableDescription* _Ptr, APIDymosim.VariableDescription* _Val)

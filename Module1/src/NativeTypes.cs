@@ -240,10 +240,6 @@ internal enum tagOPCNAMESPACETYPE
 
 internal static class Native
 {
-    [StructLayout(LayoutKind.Sequential, Size = 28)]
-    [NativeCppClass]
-    internal struct ValueBlock { }
-
     [StructLayout(LayoutKind.Sequential, Size = 12)]
     [NativeCppClass]
     internal struct exception { }
