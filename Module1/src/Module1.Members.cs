@@ -285,7 +285,7 @@ internal partial class Module1
     /// <summary>
     /// Constructs _Count copies of _Val in the raw storage from _Ptr on, 28 bytes apart.
     /// </summary>
-    internal unsafe static void FillBlocksUnchecked(BasicString* _Ptr, uint _Count, BasicString* _Val, Native.ValueSpan* _Al)
+    internal unsafe static void FillBlocksUnchecked(BasicString* _Ptr, uint _Count, BasicString* _Val, Native.StringAllocator* _Al)
     {
         while (_Count > 0)
         {
@@ -298,7 +298,7 @@ internal partial class Module1
     /// <summary>
     /// Copy-constructs the range into raw storage at _Dest and returns the end of the copies.
     /// </summary>
-    internal unsafe static BasicString* CopyBlocksUnchecked(BasicString* _First, BasicString* _Last, BasicString* _Dest, Native.ValueSpan* _Al)
+    internal unsafe static BasicString* CopyBlocksUnchecked(BasicString* _First, BasicString* _Last, BasicString* _Dest, Native.StringAllocator* _Al)
     {
         while ((nint)_First != (nint)_Last)
         {
@@ -310,7 +310,7 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static APIDymosim.VariableDescription* CopyVariablesUnchecked(Native.VariableIterator _First, Native.VariableIterator _Last, APIDymosim.VariableDescription* _Dest, Native.ValueNode* _Al)
+    internal unsafe static APIDymosim.VariableDescription* CopyVariablesUnchecked(Native.VariableIterator _First, Native.VariableIterator _Last, APIDymosim.VariableDescription* _Dest, Native.VariableAllocator* _Al)
     {
         APIDymosim.VariableDescription* first = UncheckedVariablePointer(&_First);
         APIDymosim.VariableDescription* last = UncheckedVariablePointer(&_Last);

@@ -1217,7 +1217,7 @@ internal partial class Module1
             }
             else
             {
-                *(int*)((nint)self + 12) = (int)AllocateItemStorage((Native.ValueRef*)((nint)self + 8), _Capacity);
+                *(int*)((nint)self + 12) = (int)AllocateItemStorage((Native.ItemAllocator*)((nint)self + 8), _Capacity);
                 *(int*)((nint)self + 16) = *(int*)((nint)self + 12);
                 *(int*)((nint)self + 20) = *(int*)((nint)self + 12) + (int)_Capacity * 4;
             }
@@ -1228,7 +1228,7 @@ internal partial class Module1
 
     internal unsafe static void DestroyItemRange(Native.ItemVector* self, CItem** _First, CItem** _Last)
     {
-        DestroyItems(_First, _Last, (Native.ValueRef*)((nint)self + 8), ItemPointerCategory(&_First, &_Last));
+        DestroyItems(_First, _Last, (Native.ItemAllocator*)((nint)self + 8), ItemPointerCategory(&_First, &_Last));
     }
 
     /// <summary>
@@ -1240,20 +1240,20 @@ internal partial class Module1
         if (*(int*)((nint)self + 12) != 0)
         {
             DestroyItemRange(self, (CItem**)(*(int*)((nint)self + 12)), (CItem**)(*(int*)((nint)self + 16)));
-            DeallocateItems((Native.ValueRef*)((nint)self + 8), (CItem**)(*(int*)((nint)self + 12)), (uint)((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) >> 2));
+            DeallocateItems((Native.ItemAllocator*)((nint)self + 8), (CItem**)(*(int*)((nint)self + 12)), (uint)((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) >> 2));
         }
         *(int*)((nint)self + 12) = 0;
         *(int*)((nint)self + 16) = 0;
         *(int*)((nint)self + 20) = 0;
     }
 
-    internal unsafe static Native.ValueRef* ConstructItemAllocator(Native.ValueRef* self)
+    internal unsafe static Native.ItemAllocator* ConstructItemAllocator(Native.ItemAllocator* self)
     {
         return self;
     }
 
     [SpecialName]
-    internal unsafe static Native.ValueRef* ConstructItemAllocator(Native.ValueRef* self, Native.ValueRef* other)
+    internal unsafe static Native.ItemAllocator* ConstructItemAllocator(Native.ItemAllocator* self, Native.ItemAllocator* other)
     {
         return self;
     }
@@ -1306,16 +1306,16 @@ internal partial class Module1
 
     internal unsafe static uint ItemMaxSize(Native.ItemVector* self)
     {
-        uint result = ItemAllocatorMaxSize((Native.ValueRef*)((nint)self + 8));
+        uint result = ItemAllocatorMaxSize((Native.ItemAllocator*)((nint)self + 8));
         return result;
     }
 
-    internal unsafe static void DeallocateItems(Native.ValueRef* self, CItem** _Ptr, uint count)
+    internal unsafe static void DeallocateItems(Native.ItemAllocator* self, CItem** _Ptr, uint count)
     {
         delete((void*)_Ptr);
     }
 
-    internal unsafe static CItem** AllocateItemStorage(Native.ValueRef* self, uint _Count)
+    internal unsafe static CItem** AllocateItemStorage(Native.ItemAllocator* self, uint _Count)
     {
         CItem** result = AllocateItemBlock(_Count, 0);
         return result;
@@ -1377,7 +1377,7 @@ internal partial class Module1
         return self;
     }
 
-    internal unsafe static uint ItemAllocatorMaxSize(Native.ValueRef* self)
+    internal unsafe static uint ItemAllocatorMaxSize(Native.ItemAllocator* self)
     {
         // 1073741823 is 2^30 - 1, so a count this high times the 4-byte slot size still fits in 32
         // bits: 1073741823 * 4 = 4294967292. The zero guard keeps the result at least 1.
@@ -1417,7 +1417,7 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static Native.AuxAllocator* ConvertItemAllocator(Native.AuxAllocator* self, Native.ValueRef* other)
+    internal unsafe static Native.AuxAllocator* ConvertItemAllocator(Native.AuxAllocator* self, Native.ItemAllocator* other)
     {
         return self;
     }
@@ -1465,7 +1465,7 @@ internal partial class Module1
     /// Slots hold raw pointers, so destroying them does nothing. The items themselves are not freed
     /// here.
     /// </summary>
-    internal unsafe static void DestroyItems(CItem** _First, CItem** _Last, Native.ValueRef* _Al, Native._Scalar_ptr_iterator_tag pointerTag)
+    internal unsafe static void DestroyItems(CItem** _First, CItem** _Last, Native.ItemAllocator* _Al, Native._Scalar_ptr_iterator_tag pointerTag)
     {
     }
 
@@ -1960,7 +1960,7 @@ internal partial class Module1
             }
             else
             {
-                *(int*)((nint)self + 12) = (int)AllocateControlItemStorage((Native.ValueCell*)((nint)self + 8), _Capacity);
+                *(int*)((nint)self + 12) = (int)AllocateControlItemStorage((Native.ControlItemAllocator*)((nint)self + 8), _Capacity);
                 *(int*)((nint)self + 16) = *(int*)((nint)self + 12);
                 *(int*)((nint)self + 20) = *(int*)((nint)self + 12) + (int)_Capacity * 4;
             }
@@ -1974,7 +1974,7 @@ internal partial class Module1
         if (*(int*)((nint)self + 12) != 0)
         {
             DestroyControlItemRange(self, (CControlItem**)(*(int*)((nint)self + 12)), (CControlItem**)(*(int*)((nint)self + 16)));
-            DeallocateControlItems((Native.ValueCell*)((nint)self + 8), (CControlItem**)(*(int*)((nint)self + 12)), (uint)((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) >> 2));
+            DeallocateControlItems((Native.ControlItemAllocator*)((nint)self + 8), (CControlItem**)(*(int*)((nint)self + 12)), (uint)((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) >> 2));
         }
         *(int*)((nint)self + 12) = 0;
         *(int*)((nint)self + 16) = 0;
@@ -1983,20 +1983,20 @@ internal partial class Module1
 
     internal unsafe static CControlItem** FillControlItems(Native.ControlItemVector* self, CControlItem** _Ptr, uint _Count, CControlItem** _Val)
     {
-        FillControlItemsChecked(_Ptr, _Count, _Val, (Native.ValueCell*)((nint)self + 8), ControlPointerCategory(&_Ptr, &_Ptr), default(Native._Range_checked_iterator_tag));
+        FillControlItemsChecked(_Ptr, _Count, _Val, (Native.ControlItemAllocator*)((nint)self + 8), ControlPointerCategory(&_Ptr, &_Ptr), default(Native._Range_checked_iterator_tag));
         // Returns the slot just past the filled range. For example, filling 5 slots from p returns
         // p plus 20 bytes.
         CControlItem** result = (CControlItem**)((nint)_Ptr + (int)(_Count * 4u));
         return result;
     }
 
-    internal unsafe static Native.ValueCell* ConstructControlItemAllocator(Native.ValueCell* self)
+    internal unsafe static Native.ControlItemAllocator* ConstructControlItemAllocator(Native.ControlItemAllocator* self)
     {
         return self;
     }
 
     [SpecialName]
-    internal unsafe static Native.ValueCell* ConstructControlItemAllocator(Native.ValueCell* self, Native.ValueCell* other)
+    internal unsafe static Native.ControlItemAllocator* ConstructControlItemAllocator(Native.ControlItemAllocator* self, Native.ControlItemAllocator* other)
     {
         return self;
     }
@@ -2035,21 +2035,21 @@ internal partial class Module1
 
     internal unsafe static uint ControlItemMaxSize(Native.ControlItemVector* self)
     {
-        uint result = ControlAllocatorMaxSize((Native.ValueCell*)((nint)self + 8));
+        uint result = ControlAllocatorMaxSize((Native.ControlItemAllocator*)((nint)self + 8));
         return result;
     }
 
     internal unsafe static void DestroyControlItemRange(Native.ControlItemVector* self, CControlItem** _First, CControlItem** _Last)
     {
-        DestroyControlItems(_First, _Last, (Native.ValueCell*)((nint)self + 8), ControlPointerCategory(&_First, &_Last));
+        DestroyControlItems(_First, _Last, (Native.ControlItemAllocator*)((nint)self + 8), ControlPointerCategory(&_First, &_Last));
     }
 
-    internal unsafe static void DeallocateControlItems(Native.ValueCell* self, CControlItem** _Ptr, uint count)
+    internal unsafe static void DeallocateControlItems(Native.ControlItemAllocator* self, CControlItem** _Ptr, uint count)
     {
         delete((void*)_Ptr);
     }
 
-    internal unsafe static CControlItem** AllocateControlItemStorage(Native.ValueCell* self, uint _Count)
+    internal unsafe static CControlItem** AllocateControlItemStorage(Native.ControlItemAllocator* self, uint _Count)
     {
         CControlItem** result = AllocateControlItemBlock(_Count, 0);
         return result;
@@ -2091,7 +2091,7 @@ internal partial class Module1
         return self;
     }
 
-    internal unsafe static uint ControlAllocatorMaxSize(Native.ValueCell* self)
+    internal unsafe static uint ControlAllocatorMaxSize(Native.ControlItemAllocator* self)
     {
         uint num = 1073741823;
         uint num2 = ((0 < num) ? num : 1);
@@ -2123,11 +2123,11 @@ internal partial class Module1
 
     internal unsafe static CControlItem** CopyControlItems(Native.ControlItemVector* self, CControlItem** _First, CControlItem** _Last, CControlItem** _Ptr)
     {
-        CControlItem** result = CopyControlItemsForward(_First, _Last, _Ptr, (Native.ValueCell*)((nint)self + 8), ControlPointerCategory(&_First, &_Last), default(Native._Range_checked_iterator_tag));
+        CControlItem** result = CopyControlItemsForward(_First, _Last, _Ptr, (Native.ControlItemAllocator*)((nint)self + 8), ControlPointerCategory(&_First, &_Last), default(Native._Range_checked_iterator_tag));
         return result;
     }
 
-    internal unsafe static Native.AuxAllocator* ConvertControlAllocator(Native.AuxAllocator* self, Native.ValueCell* other)
+    internal unsafe static Native.AuxAllocator* ConvertControlAllocator(Native.AuxAllocator* self, Native.ControlItemAllocator* other)
     {
         return self;
     }
@@ -2137,12 +2137,12 @@ internal partial class Module1
         return default(Native._Scalar_ptr_iterator_tag);
     }
 
-    internal unsafe static void FillControlItemsChecked(CControlItem** _First, uint _Count, CControlItem** _Val, Native.ValueCell* allocator, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
+    internal unsafe static void FillControlItemsChecked(CControlItem** _First, uint _Count, CControlItem** _Val, Native.ControlItemAllocator* allocator, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
         FillControlItemCount(_First, _Count, _Val, checkedTag);
     }
 
-    internal unsafe static void DestroyControlItems(CControlItem** _First, CControlItem** _Last, Native.ValueCell* _Al, Native._Scalar_ptr_iterator_tag pointerTag)
+    internal unsafe static void DestroyControlItems(CControlItem** _First, CControlItem** _Last, Native.ControlItemAllocator* _Al, Native._Scalar_ptr_iterator_tag pointerTag)
     {
     }
 
@@ -2174,7 +2174,7 @@ internal partial class Module1
         return default(Native._Undefined_move_tag);
     }
 
-    internal unsafe static CControlItem** MoveControlItems(CControlItem** _First, CControlItem** _Last, CControlItem** _Dest, Native.ValueCell* _Al, Native._Undefined_move_tag moveTag, Native._Range_checked_iterator_tag checkedTag)
+    internal unsafe static CControlItem** MoveControlItems(CControlItem** _First, CControlItem** _Last, CControlItem** _Dest, Native.ControlItemAllocator* _Al, Native._Undefined_move_tag moveTag, Native._Range_checked_iterator_tag checkedTag)
     {
         CControlItem** result = CopyControlItemsForward(_First, _Last, _Dest, _Al, ControlPointerCategory(&_First, &_Last), checkedTag);
         return result;
@@ -2218,7 +2218,7 @@ internal partial class Module1
         }
     }
 
-    internal unsafe static CControlItem** CopyControlItemsForward(CControlItem** _First, CControlItem** _Last, CControlItem** _Dest, Native.ValueCell* allocator, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
+    internal unsafe static CControlItem** CopyControlItemsForward(CControlItem** _First, CControlItem** _Last, CControlItem** _Dest, Native.ControlItemAllocator* allocator, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
         uint num = (uint)((int)((nint)_Last - (nint)_First) >> 2);
         uint num2 = num;
@@ -2304,13 +2304,13 @@ internal partial class Module1
         DestroyBlockHolderBase((Native.BlockHolderBase*)self);
     }
 
-    internal unsafe static Native.ValueSpan* ConstructBlockAllocator(Native.ValueSpan* self)
+    internal unsafe static Native.StringAllocator* ConstructBlockAllocator(Native.StringAllocator* self)
     {
         return self;
     }
 
     [SpecialName]
-    internal unsafe static Native.ValueSpan* ConstructBlockAllocator(Native.ValueSpan* self, Native.ValueSpan* other)
+    internal unsafe static Native.StringAllocator* ConstructBlockAllocator(Native.StringAllocator* self, Native.StringAllocator* other)
     {
         return self;
     }
@@ -2354,7 +2354,7 @@ internal partial class Module1
             }
             else
             {
-                *(int*)((nint)self + 12) = (int)AllocateBlockStorage((Native.ValueSpan*)((nint)self + 8), _Capacity);
+                *(int*)((nint)self + 12) = (int)AllocateBlockStorage((Native.StringAllocator*)((nint)self + 8), _Capacity);
                 *(int*)((nint)self + 16) = *(int*)((nint)self + 12);
                 *(int*)((nint)self + 20) = *(int*)((nint)self + 12) + (int)_Capacity * 28;
             }
@@ -2365,7 +2365,7 @@ internal partial class Module1
 
     internal unsafe static void DestroyBlockRange(Native.BlockVector* self, BasicString* _First, BasicString* _Last)
     {
-        DestroyBlocks(_First, _Last, (Native.ValueSpan*)((nint)self + 8), BlockPointerCategory(&_First, &_Last));
+        DestroyBlocks(_First, _Last, (Native.StringAllocator*)((nint)self + 8), BlockPointerCategory(&_First, &_Last));
     }
 
     internal unsafe static void TidyBlocks(Native.BlockVector* self)
@@ -2373,7 +2373,7 @@ internal partial class Module1
         if (*(int*)((nint)self + 12) != 0)
         {
             DestroyBlockRange(self, (BasicString*)(*(int*)((nint)self + 12)), (BasicString*)(*(int*)((nint)self + 16)));
-            DeallocateBlocks((Native.ValueSpan*)((nint)self + 8), (BasicString*)(*(int*)((nint)self + 12)), (uint)((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) / 28));
+            DeallocateBlocks((Native.StringAllocator*)((nint)self + 8), (BasicString*)(*(int*)((nint)self + 12)), (uint)((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) / 28));
         }
         *(int*)((nint)self + 12) = 0;
         *(int*)((nint)self + 16) = 0;
@@ -2382,7 +2382,7 @@ internal partial class Module1
 
     internal unsafe static BasicString* FillBlocks(Native.BlockVector* self, BasicString* _Ptr, uint _Count, BasicString* _Val)
     {
-        FillBlocksUnchecked(_Ptr, _Count, _Val, (Native.ValueSpan*)((nint)self + 8));
+        FillBlocksUnchecked(_Ptr, _Count, _Val, (Native.StringAllocator*)((nint)self + 8));
         BasicString* result = (BasicString*)((nint)_Ptr + (int)(_Count * 28u));
         return result;
     }
@@ -2399,12 +2399,12 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static void DeallocateBlocks(Native.ValueSpan* self, BasicString* _Ptr, uint count)
+    internal unsafe static void DeallocateBlocks(Native.StringAllocator* self, BasicString* _Ptr, uint count)
     {
         delete((void*)_Ptr);
     }
 
-    internal unsafe static BasicString* AllocateBlockStorage(Native.ValueSpan* self, uint _Count)
+    internal unsafe static BasicString* AllocateBlockStorage(Native.StringAllocator* self, uint _Count)
     {
         BasicString* result = AllocateBlockArray(_Count, 0);
         return result;
@@ -2412,7 +2412,7 @@ internal partial class Module1
 
     internal unsafe static uint BlockMaxSize(Native.BlockVector* self)
     {
-        uint result = BlockAllocatorMaxSize((Native.ValueSpan*)((nint)self + 8));
+        uint result = BlockAllocatorMaxSize((Native.StringAllocator*)((nint)self + 8));
         return result;
     }
 
@@ -2471,7 +2471,7 @@ internal partial class Module1
         return self;
     }
 
-    internal unsafe static uint BlockAllocatorMaxSize(Native.ValueSpan* self)
+    internal unsafe static uint BlockAllocatorMaxSize(Native.StringAllocator* self)
     {
         // 153391689 * 28 = 4294967292, the largest count whose 28-byte elements still fit in 32
         // bits.
@@ -2516,11 +2516,11 @@ internal partial class Module1
 
     internal unsafe static BasicString* CopyBlocks(Native.BlockVector* self, BasicString* _First, BasicString* _Last, BasicString* _Ptr)
     {
-        BasicString* result = CopyBlocksUnchecked(_First, _Last, _Ptr, (Native.ValueSpan*)((nint)self + 8));
+        BasicString* result = CopyBlocksUnchecked(_First, _Last, _Ptr, (Native.StringAllocator*)((nint)self + 8));
         return result;
     }
 
-    internal unsafe static Native.AuxAllocator* ConvertBlockAllocator(Native.AuxAllocator* self, Native.ValueSpan* other)
+    internal unsafe static Native.AuxAllocator* ConvertBlockAllocator(Native.AuxAllocator* self, Native.StringAllocator* other)
     {
         return self;
     }
@@ -2546,7 +2546,7 @@ internal partial class Module1
     /// Blocks own storage, so each one is destroyed in turn, 28 bytes apart. Unlike the pointer
     /// vectors, this step does real work.
     /// </summary>
-    internal unsafe static void DestroyBlocks(BasicString* _First, BasicString* _Last, Native.ValueSpan* _Al, Native._Nonscalar_ptr_iterator_tag pointerTag)
+    internal unsafe static void DestroyBlocks(BasicString* _First, BasicString* _Last, Native.StringAllocator* _Al, Native._Nonscalar_ptr_iterator_tag pointerTag)
     {
         while ((nint)_First != (nint)_Last)
         {
@@ -2569,12 +2569,12 @@ internal partial class Module1
         return default(Native._Swap_move_tag);
     }
 
-    internal unsafe static void ConstructBlockAt(Native.ValueSpan* self, BasicString* _Ptr, BasicString* _Val)
+    internal unsafe static void ConstructBlockAt(Native.StringAllocator* self, BasicString* _Ptr, BasicString* _Val)
     {
         ConstructBlockCopy(_Ptr, _Val);
     }
 
-    internal unsafe static void DestroyBlockAt(Native.ValueSpan* self, BasicString* _Ptr)
+    internal unsafe static void DestroyBlockAt(Native.StringAllocator* self, BasicString* _Ptr)
     {
         DestroyBlockObject(_Ptr);
     }
@@ -3077,7 +3077,7 @@ internal partial class Module1
 
     internal unsafe static CItem** FillItems(Native.ItemVector* self, CItem** _Ptr, uint _Count, CItem** _Val)
     {
-        FillItemsChecked(_Ptr, _Count, _Val, (Native.ValueRef*)((nint)self + 8), ItemPointerCategory(&_Ptr, &_Ptr), default(Native._Range_checked_iterator_tag));
+        FillItemsChecked(_Ptr, _Count, _Val, (Native.ItemAllocator*)((nint)self + 8), ItemPointerCategory(&_Ptr, &_Ptr), default(Native._Range_checked_iterator_tag));
         CItem** result = (CItem**)((nint)_Ptr + (int)(_Count * 4u));
         return result;
     }
@@ -3226,11 +3226,11 @@ internal partial class Module1
 
     internal unsafe static CItem** CopyItems(Native.ItemVector* self, CItem** _First, CItem** _Last, CItem** _Ptr)
     {
-        CItem** result = CopyItemsToDest(_First, _Last, _Ptr, (Native.ValueRef*)((nint)self + 8), ItemPointerCategory(&_First, &_Last), default(Native._Range_checked_iterator_tag));
+        CItem** result = CopyItemsToDest(_First, _Last, _Ptr, (Native.ItemAllocator*)((nint)self + 8), ItemPointerCategory(&_First, &_Last), default(Native._Range_checked_iterator_tag));
         return result;
     }
 
-    internal unsafe static void FillItemsChecked(CItem** _First, uint _Count, CItem** _Val, Native.ValueRef* allocator, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
+    internal unsafe static void FillItemsChecked(CItem** _First, uint _Count, CItem** _Val, Native.ItemAllocator* allocator, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
         FillItemCount(_First, _Count, _Val, checkedTag);
     }
@@ -3249,7 +3249,7 @@ internal partial class Module1
         return default(Native._Undefined_move_tag);
     }
 
-    internal unsafe static CItem** MoveItems(CItem** _First, CItem** _Last, CItem** _Dest, Native.ValueRef* _Al, Native._Undefined_move_tag moveTag, Native._Range_checked_iterator_tag checkedTag)
+    internal unsafe static CItem** MoveItems(CItem** _First, CItem** _Last, CItem** _Dest, Native.ItemAllocator* _Al, Native._Undefined_move_tag moveTag, Native._Range_checked_iterator_tag checkedTag)
     {
         CItem** result = CopyItemsToDest(_First, _Last, _Dest, _Al, ItemPointerCategory(&_First, &_Last), checkedTag);
         return result;
@@ -3283,7 +3283,7 @@ internal partial class Module1
         }
     }
 
-    internal unsafe static CItem** CopyItemsToDest(CItem** _First, CItem** _Last, CItem** _Dest, Native.ValueRef* allocator, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
+    internal unsafe static CItem** CopyItemsToDest(CItem** _First, CItem** _Last, CItem** _Dest, Native.ItemAllocator* allocator, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
         uint num = (uint)((int)((nint)_Last - (nint)_First) >> 2);
         uint num2 = num;
@@ -3513,7 +3513,7 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static Native.ValueTag* ConstructTagAllocator(Native.ValueTag* self)
+    internal unsafe static Native.MapEntryAllocator* ConstructMapEntryAllocator(Native.MapEntryAllocator* self)
     {
         return self;
     }
@@ -3571,7 +3571,7 @@ internal partial class Module1
             }
             else
             {
-                *(int*)((nint)self + 12) = (int)AllocateVariableStorage((Native.ValueNode*)((nint)self + 8), _Capacity);
+                *(int*)((nint)self + 12) = (int)AllocateVariableStorage((Native.VariableAllocator*)((nint)self + 8), _Capacity);
                 *(int*)((nint)self + 16) = *(int*)((nint)self + 12);
                 *(int*)((nint)self + 20) = *(int*)((nint)self + 12) + (int)_Capacity * 40;
             }
@@ -3585,7 +3585,7 @@ internal partial class Module1
         if (*(int*)((nint)self + 12) != 0)
         {
             DestroyVariableRange(self, (APIDymosim.VariableDescription*)(*(int*)((nint)self + 12)), (APIDymosim.VariableDescription*)(*(int*)((nint)self + 16)));
-            DeallocateVariables((Native.ValueNode*)((nint)self + 8), (APIDymosim.VariableDescription*)(*(int*)((nint)self + 12)), (uint)((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) / 40));
+            DeallocateVariables((Native.VariableAllocator*)((nint)self + 8), (APIDymosim.VariableDescription*)(*(int*)((nint)self + 12)), (uint)((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) / 40));
         }
         *(int*)((nint)self + 12) = 0;
         *(int*)((nint)self + 16) = 0;
@@ -3593,7 +3593,7 @@ internal partial class Module1
     }
 
     [SpecialName]
-    internal unsafe static Native.ValueNode* ConstructVariableAllocator(Native.ValueNode* self, Native.ValueNode* other)
+    internal unsafe static Native.VariableAllocator* ConstructVariableAllocator(Native.VariableAllocator* self, Native.VariableAllocator* other)
     {
         return self;
     }
@@ -3622,7 +3622,7 @@ internal partial class Module1
     }
 
     [SpecialName]
-    internal unsafe static Native.ValueTag* ConstructTagAllocator(Native.ValueTag* self, Native.ValueTag* other)
+    internal unsafe static Native.MapEntryAllocator* ConstructMapEntryAllocator(Native.MapEntryAllocator* self, Native.MapEntryAllocator* other)
     {
         return self;
     }
@@ -3692,21 +3692,21 @@ internal partial class Module1
 
     internal unsafe static uint VariableMaxSize(Native.VariableVector* self)
     {
-        uint result = VariableAllocatorMaxSize((Native.ValueNode*)((nint)self + 8));
+        uint result = VariableAllocatorMaxSize((Native.VariableAllocator*)((nint)self + 8));
         return result;
     }
 
     internal unsafe static void DestroyVariableRange(Native.VariableVector* self, APIDymosim.VariableDescription* _First, APIDymosim.VariableDescription* _Last)
     {
-        DestroyVariables(_First, _Last, (Native.ValueNode*)((nint)self + 8), VariablePointerCategory(&_First, &_Last));
+        DestroyVariables(_First, _Last, (Native.VariableAllocator*)((nint)self + 8), VariablePointerCategory(&_First, &_Last));
     }
 
-    internal unsafe static void DeallocateVariables(Native.ValueNode* self, APIDymosim.VariableDescription* _Ptr, uint count)
+    internal unsafe static void DeallocateVariables(Native.VariableAllocator* self, APIDymosim.VariableDescription* _Ptr, uint count)
     {
         delete((void*)_Ptr);
     }
 
-    internal unsafe static APIDymosim.VariableDescription* AllocateVariableStorage(Native.ValueNode* self, uint _Count)
+    internal unsafe static APIDymosim.VariableDescription* AllocateVariableStorage(Native.VariableAllocator* self, uint _Count)
     {
         APIDymosim.VariableDescription* result = AllocateVariableBlock(_Count, 0);
         return result;
@@ -3744,7 +3744,7 @@ internal partial class Module1
 
     internal unsafe static uint MapMaxSize(Native.ItemMap* self)
     {
-        uint result = TagAllocatorMaxSize((Native.ValueTag*)((nint)self + 20));
+        uint result = MapEntryAllocatorMaxSize((Native.MapEntryAllocator*)((nint)self + 20));
         return result;
     }
 
@@ -3873,7 +3873,7 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static uint VariableAllocatorMaxSize(Native.ValueNode* self)
+    internal unsafe static uint VariableAllocatorMaxSize(Native.VariableAllocator* self)
     {
         // 107374182 * 40 = 4294967280, the largest count of 40-byte variable descriptions that
         // still fits in 32 bits.
@@ -3893,7 +3893,7 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static uint TagAllocatorMaxSize(Native.ValueTag* self)
+    internal unsafe static uint MapEntryAllocatorMaxSize(Native.MapEntryAllocator* self)
     {
         // 67108863 * 64 = 4294967232, which still fits in 32 bits.
         uint num = 67108863;
@@ -3915,7 +3915,7 @@ internal partial class Module1
 
     internal unsafe static APIDymosim.VariableDescription* CopyVariables(Native.VariableVector* self, Native.VariableIterator _First, Native.VariableIterator _Last, APIDymosim.VariableDescription* _Ptr)
     {
-        APIDymosim.VariableDescription* result = CopyVariablesUnchecked(_First, _Last, _Ptr, (Native.ValueNode*)((nint)self + 8));
+        APIDymosim.VariableDescription* result = CopyVariablesUnchecked(_First, _Last, _Ptr, (Native.VariableAllocator*)((nint)self + 8));
         return result;
     }
 
@@ -3928,7 +3928,7 @@ internal partial class Module1
     {
     }
 
-    internal unsafe static Native.AuxAllocator* ConvertVariableAllocator(Native.AuxAllocator* self, Native.ValueNode* other)
+    internal unsafe static Native.AuxAllocator* ConvertVariableAllocator(Native.AuxAllocator* self, Native.VariableAllocator* other)
     {
         return self;
     }
@@ -3946,12 +3946,12 @@ internal partial class Module1
         }
     }
 
-    internal unsafe static Native.NodePointerAllocator* ConvertNodePointerAllocator(Native.NodePointerAllocator* self, Native.ValueTag* other)
+    internal unsafe static Native.NodePointerAllocator* ConvertNodePointerAllocator(Native.NodePointerAllocator* self, Native.MapEntryAllocator* other)
     {
         return self;
     }
 
-    internal unsafe static Native.NodeAllocator* ConvertNodeAllocator(Native.NodeAllocator* self, Native.ValueTag* other)
+    internal unsafe static Native.NodeAllocator* ConvertNodeAllocator(Native.NodeAllocator* self, Native.MapEntryAllocator* other)
     {
         return self;
     }
@@ -3968,7 +3968,7 @@ internal partial class Module1
         }
     }
 
-    internal unsafe static Native.AuxAllocator* ConvertTagAllocator(Native.AuxAllocator* self, Native.ValueTag* other)
+    internal unsafe static Native.AuxAllocator* ConvertMapEntryAllocator(Native.AuxAllocator* self, Native.MapEntryAllocator* other)
     {
         return self;
     }
@@ -3994,7 +3994,7 @@ internal partial class Module1
         return default(Native._Nonscalar_ptr_iterator_tag);
     }
 
-    internal unsafe static void DestroyVariables(APIDymosim.VariableDescription* _First, APIDymosim.VariableDescription* _Last, Native.ValueNode* _Al, Native._Nonscalar_ptr_iterator_tag pointerTag)
+    internal unsafe static void DestroyVariables(APIDymosim.VariableDescription* _First, APIDymosim.VariableDescription* _Last, Native.VariableAllocator* _Al, Native._Nonscalar_ptr_iterator_tag pointerTag)
     {
         while ((nint)_First != (nint)_Last)
         {
@@ -4003,7 +4003,7 @@ internal partial class Module1
         }
     }
 
-    internal unsafe static void DestroyVariableAt(Native.ValueNode* self, APIDymosim.VariableDescription* _Ptr)
+    internal unsafe static void DestroyVariableAt(Native.VariableAllocator* self, APIDymosim.VariableDescription* _Ptr)
     {
         DestroyVariableObject(_Ptr);
     }
@@ -4040,7 +4040,7 @@ internal partial class Module1
         DestroyBlock((BasicString*)self);
     }
 
-    internal unsafe static void ConstructVariableAt(Native.ValueNode* self, APIDymosim.VariableDescription* _Ptr, APIDymosim.VariableDescription* _Val)
+    internal unsafe static void ConstructVariableAt(Native.VariableAllocator* self, APIDymosim.VariableDescription* _Ptr, APIDymosim.VariableDescription* _Val)
     {
         ConstructVariableCopy(_Ptr, _Val);
     }

@@ -402,23 +402,23 @@ internal static class Native
 
     [StructLayout(LayoutKind.Sequential, Size = 1)]
     [NativeCppClass]
-    internal struct ValueRef { }
+    internal struct ItemAllocator { }
 
     [StructLayout(LayoutKind.Sequential, Size = 1)]
     [NativeCppClass]
-    internal struct ValueCell { }
+    internal struct ControlItemAllocator { }
 
     [StructLayout(LayoutKind.Sequential, Size = 1)]
     [NativeCppClass]
-    internal struct ValueSpan { }
+    internal struct StringAllocator { }
 
     [StructLayout(LayoutKind.Sequential, Size = 1)]
     [NativeCppClass]
-    internal struct ValueNode { }
+    internal struct VariableAllocator { }
 
     [StructLayout(LayoutKind.Sequential, Size = 1)]
     [NativeCppClass]
-    internal struct ValueTag { }
+    internal struct MapEntryAllocator { }
 
     [StructLayout(LayoutKind.Sequential, Size = 1)]
     [NativeCppClass]
