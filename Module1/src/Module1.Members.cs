@@ -193,7 +193,7 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static BasicString* AllocateBlockArray(uint _Count, int hint)
+    internal unsafe static BasicString* AllocateStringBlock(uint _Count, int hint)
     {
         BasicString* result = (BasicString*)@new(_Count * 28u);
         return result;
@@ -227,7 +227,7 @@ internal partial class Module1
         ThrowLengthError("vector<T> too long");
     }
 
-    internal static void ThrowBlocksTooLong()
+    internal static void ThrowStringsTooLong()
     {
         ThrowLengthError("vector<T> too long");
     }
@@ -238,7 +238,7 @@ internal partial class Module1
     }
 
     /// <summary>
-    /// Throws a native length error: a logic_error whose message block sits 12 bytes in, where
+    /// Throws a native length error: a logic_error whose message string sits 12 bytes in, where
     /// LogicErrorText reads it.
     /// </summary>
     internal unsafe static void ThrowLengthError(string text)
@@ -246,7 +246,7 @@ internal partial class Module1
         IntPtr ansi = Marshal.StringToHGlobalAnsi(text);
         Native.logic_error* error = (Native.logic_error*)@new(40u);
         ConstructException((Native.exception*)error);
-        ConstructBlock((BasicString*)((nint)error + 12), (sbyte*)ansi.ToPointer());
+        ConstructString((BasicString*)((nint)error + 12), (sbyte*)ansi.ToPointer());
         Marshal.FreeHGlobal(ansi);
         fixed (_s__ThrowInfo* info = &lengthErrorThrowInfo)
         {
@@ -255,19 +255,19 @@ internal partial class Module1
     }
 
     /// <summary>
-    /// Copy-constructs a block in place at _Ptr, which holds no block yet.
+    /// Copy-constructs a string in place at _Ptr, which holds no string yet.
     /// </summary>
-    internal unsafe static void ConstructBlockCopy(BasicString* _Ptr, BasicString* _Val)
+    internal unsafe static void ConstructStringCopy(BasicString* _Ptr, BasicString* _Val)
     {
         BasicString* ptr = (BasicString*)@new(28u, _Ptr);
         if (ptr != null)
         {
-            ConstructBlock(ptr, _Val);
+            ConstructString(ptr, _Val);
         }
     }
 
     /// <summary>
-    /// A variable description is its name block followed by three 4-byte fields at offsets 28 to
+    /// A variable description is its name string followed by three 4-byte fields at offsets 28 to
     /// 36. The copy is constructed in place at _Ptr.
     /// </summary>
     internal unsafe static void ConstructVariableCopy(APIDymosim.VariableDescription* _Ptr, APIDymosim.VariableDescription* _Val)
@@ -275,7 +275,7 @@ internal partial class Module1
         APIDymosim.VariableDescription* ptr = (APIDymosim.VariableDescription*)@new(40u, _Ptr);
         if (ptr != null)
         {
-            ConstructBlock((BasicString*)ptr, (BasicString*)_Val);
+            ConstructString((BasicString*)ptr, (BasicString*)_Val);
             *(int*)((nint)ptr + 28) = *(int*)((nint)_Val + 28);
             *(int*)((nint)ptr + 32) = *(int*)((nint)_Val + 32);
             *(int*)((nint)ptr + 36) = *(int*)((nint)_Val + 36);
@@ -285,11 +285,11 @@ internal partial class Module1
     /// <summary>
     /// Constructs _Count copies of _Val in the raw storage from _Ptr on, 28 bytes apart.
     /// </summary>
-    internal unsafe static void FillBlocksUnchecked(BasicString* _Ptr, uint _Count, BasicString* _Val, Native.StringAllocator* _Al)
+    internal unsafe static void FillStringsUnchecked(BasicString* _Ptr, uint _Count, BasicString* _Val, Native.StringAllocator* _Al)
     {
         while (_Count > 0)
         {
-            ConstructBlockAt(_Al, _Ptr, _Val);
+            ConstructStringAt(_Al, _Ptr, _Val);
             _Count -= 1;
             _Ptr = (BasicString*)((nint)_Ptr + 28);
         }
@@ -298,11 +298,11 @@ internal partial class Module1
     /// <summary>
     /// Copy-constructs the range into raw storage at _Dest and returns the end of the copies.
     /// </summary>
-    internal unsafe static BasicString* CopyBlocksUnchecked(BasicString* _First, BasicString* _Last, BasicString* _Dest, Native.StringAllocator* _Al)
+    internal unsafe static BasicString* CopyStringsUnchecked(BasicString* _First, BasicString* _Last, BasicString* _Dest, Native.StringAllocator* _Al)
     {
         while ((nint)_First != (nint)_Last)
         {
-            ConstructBlockAt(_Al, _Dest, _First);
+            ConstructStringAt(_Al, _Dest, _First);
             _Dest = (BasicString*)((nint)_Dest + 28);
             _First = (BasicString*)((nint)_First + 28);
         }
@@ -343,7 +343,7 @@ internal partial class Module1
         DestroyMapAllocBase((Native.MapAllocBase*)self);
     }
 
-    internal unsafe static void DestroyBlockHolderBase(Native.BlockHolderBase* self)
+    internal unsafe static void DestroyStringHolderBase(Native.StringHolderBase* self)
     {
         DestroyMapAllocBase((Native.MapAllocBase*)self);
     }
@@ -353,10 +353,10 @@ internal partial class Module1
         DestroyMapAllocBase((Native.MapAllocBase*)self);
     }
 
-    internal unsafe static void DestroyBlockVector(Native.BlockVector* self)
+    internal unsafe static void DestroyStringVector(Native.StringVector* self)
     {
-        TidyBlocks(self);
-        DestroyBlockHolder((Native.BlockHolder*)self);
+        TidyStrings(self);
+        DestroyStringHolder((Native.StringHolder*)self);
     }
 
     /// <summary>
@@ -385,17 +385,17 @@ internal partial class Module1
     }
 
     /// <summary>
-    /// An entry is the key block followed by the item attributes at offset 28.
+    /// An entry is the key string followed by the item attributes at offset 28.
     /// </summary>
     internal unsafe static void DestroyMapEntry(Native.MapEntry* self)
     {
-        DestroyBlock((BasicString*)self);
+        DestroyString((BasicString*)self);
         DestroyItemAttributes((COPCServer.ITEM_ATTRIBUTES*)((nint)self + 28));
     }
 
     /// <summary>
     /// Item layout: the value variant at offset 8, its time stamp at 24, the quality at 32, the
-    /// error code at 36 and the item ID block at 48.
+    /// error code at 36 and the item ID string at 48.
     /// </summary>
     internal unsafe static int SetItemValue(CItem* self, tagVARIANT* pvNewValue, int hrError, ushort wQuality)
     {
@@ -409,7 +409,7 @@ internal partial class Module1
     internal unsafe static void DestroyItem(CItem* self)
     {
         ClearVariant((_variant_t*)((nint)self + 8));
-        DestroyBlock((BasicString*)((nint)self + 48));
+        DestroyString((BasicString*)((nint)self + 48));
     }
 
     /// <summary>
@@ -436,7 +436,7 @@ internal partial class Module1
 
     internal unsafe static void DestroyItemNode(CItemNode* self)
     {
-        DestroyBlock((BasicString*)((nint)self + 28));
+        DestroyString((BasicString*)((nint)self + 28));
     }
 
     /// <summary>
@@ -491,7 +491,7 @@ internal partial class Module1
 
     /// <summary>
     /// Node layout: data at offset 4, then the parent, next, previous, first-child and last-child
-    /// links at 8 to 24, and the name block at 28.
+    /// links at 8 to 24, and the name string at 28.
     /// </summary>
     internal unsafe static CItemNode* NewItemNode(void* pData, sbyte* pszName, CItemNode* hParent)
     {
@@ -502,7 +502,7 @@ internal partial class Module1
         *(int*)((nint)node + 16) = 0;
         *(int*)((nint)node + 20) = 0;
         *(int*)((nint)node + 24) = 0;
-        ConstructBlock((BasicString*)((nint)node + 28), pszName);
+        ConstructString((BasicString*)((nint)node + 28), pszName);
         return node;
     }
 
@@ -548,14 +548,14 @@ internal partial class Module1
             BasicString name;
             if (dot != null)
             {
-                ConstructBlockRange(&name, part, dot);
+                ConstructStringRange(&name, part, dot);
             }
             else
             {
-                ConstructBlock(&name, part);
+                ConstructString(&name, part);
             }
-            node = FindPeerNode(self, BlockText(&name), node);
-            DestroyBlock(&name);
+            node = FindPeerNode(self, StringText(&name), node);
+            DestroyString(&name);
             if (dot == null || node == null)
             {
                 return node;
@@ -573,7 +573,7 @@ internal partial class Module1
     internal unsafe static void CollectLeaves(CHierBrowser* self)
     {
         CItemTree* tree = (CItemTree*)(*(int*)((nint)self + 4));
-        Native.BlockVector* names = (Native.BlockVector*)((nint)self + 84);
+        Native.StringVector* names = (Native.StringVector*)((nint)self + 84);
         uint count = 0;
         CItemNode* node;
         for (node = (CItemNode*)(*(int*)((nint)self + 12)); node != null; node = GetNextSibling(tree, node))
@@ -583,13 +583,13 @@ internal partial class Module1
                 count++;
             }
         }
-        TidyBlocks(names);
-        AllocateBlocks(names, count);
+        TidyStrings(names);
+        AllocateStrings(names, count);
         for (node = (CItemNode*)(*(int*)((nint)self + 12)); node != null; node = GetNextSibling(tree, node))
         {
             if (GetChildNode(tree, node) == null)
             {
-                ConstructBlock((BasicString*)(*(int*)((nint)names + 16)), (BasicString*)((nint)node + 28));
+                ConstructString((BasicString*)(*(int*)((nint)names + 16)), (BasicString*)((nint)node + 28));
                 *(int*)((nint)names + 16) = *(int*)((nint)names + 16) + 28;
             }
         }

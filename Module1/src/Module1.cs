@@ -116,17 +116,17 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern BasicString* ConstructBlock(BasicString* self, BasicString* _Right);
+    public unsafe static extern BasicString* ConstructString(BasicString* self, BasicString* _Right);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern void DestroyBlock(BasicString* self);
+    public unsafe static extern void DestroyString(BasicString* self);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern sbyte* BlockText(BasicString* self);
+    public unsafe static extern sbyte* StringText(BasicString* self);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("msvcrt140d.dll", CallingConvention = CallingConvention.Cdecl, SetLastError = true)]
@@ -205,7 +205,7 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern BasicString* ConstructBlock(BasicString* self, sbyte* _Ptr);
+    public unsafe static extern BasicString* ConstructString(BasicString* self, sbyte* _Ptr);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("KERNEL32.dll", CallingConvention = CallingConvention.StdCall, SetLastError = true)]
@@ -254,12 +254,12 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern BasicString* AssignBlock(BasicString* self, sbyte* _Ptr);
+    public unsafe static extern BasicString* AssignString(BasicString* self, sbyte* _Ptr);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern BasicString* AppendBlock(BasicString* self, sbyte* _Ptr);
+    public unsafe static extern BasicString* AppendString(BasicString* self, sbyte* _Ptr);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.Cdecl, SetLastError = true)]
@@ -330,28 +330,28 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern BasicString* ConstructBlock(BasicString* self);
+    public unsafe static extern BasicString* ConstructString(BasicString* self);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern BasicString* AssignBlock(BasicString* self, BasicString* _Ptr);
+    public unsafe static extern BasicString* AssignString(BasicString* self, BasicString* _Ptr);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern void TidyBlock(BasicString* self);
+    public unsafe static extern void TidyString(BasicString* self);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [return: MarshalAs(UnmanagedType.U1)]
-    public unsafe static extern bool IsBlockEmpty(BasicString* self);
+    public unsafe static extern bool IsStringEmpty(BasicString* self);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern void SwapBlock(BasicString* self, BasicString* other);
+    public unsafe static extern void SwapString(BasicString* self, BasicString* other);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.Unmanaged | MethodImplOptions.PreserveSig)]
@@ -391,27 +391,27 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern BasicString* AppendBlock(BasicString* self, BasicString* other);
+    public unsafe static extern BasicString* AppendString(BasicString* self, BasicString* other);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern BasicString* ConstructBlockRange(BasicString* self, sbyte* _Ptr, sbyte* _Tmp);
+    public unsafe static extern BasicString* ConstructStringRange(BasicString* self, sbyte* _Ptr, sbyte* _Tmp);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern uint FindInBlock(BasicString* self, sbyte* text, uint offset);
+    public unsafe static extern uint FindInString(BasicString* self, sbyte* text, uint offset);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern BasicString* AssignBlockPart(BasicString* self, BasicString* other, uint off, uint count);
+    public unsafe static extern BasicString* AssignStringPart(BasicString* self, BasicString* other, uint off, uint count);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern int CompareBlock(BasicString* self, sbyte* _Ptr);
+    public unsafe static extern int CompareString(BasicString* self, sbyte* _Ptr);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("msvcrt140d.dll", CallingConvention = CallingConvention.Cdecl, SetLastError = true)]
@@ -426,7 +426,7 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.Cdecl, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern BasicString* ConcatBlock(BasicString* result, BasicString* left, BasicString* right);
+    public unsafe static extern BasicString* ConcatString(BasicString* result, BasicString* left, BasicString* right);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("KERNEL32.dll", CallingConvention = CallingConvention.StdCall, SetLastError = true)]
@@ -489,12 +489,12 @@ internal partial class Module1
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.Cdecl, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [return: MarshalAs(UnmanagedType.U1)]
-    public unsafe static extern bool BlockLess(BasicString* left, BasicString* right);
+    public unsafe static extern bool StringLess(BasicString* left, BasicString* right);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.ThisCall, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern uint BlockLength(BasicString* self);
+    public unsafe static extern uint StringLength(BasicString* self);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("ADVAPI32.dll", CallingConvention = CallingConvention.StdCall, SetLastError = true)]
@@ -549,7 +549,7 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [DllImport("MSVCP140D.dll", CallingConvention = CallingConvention.Cdecl, SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    public unsafe static extern BasicString* ConcatBlock(BasicString* result, BasicString* left, sbyte* right);
+    public unsafe static extern BasicString* ConcatString(BasicString* result, BasicString* left, sbyte* right);
 
     [SuppressUnmanagedCodeSecurity]
     [DllImport("KERNEL32.dll", CallingConvention = CallingConvention.StdCall, SetLastError = true)]
@@ -966,8 +966,8 @@ internal partial class Module1
 
     internal unsafe static sbyte* LogicErrorText(Native.logic_error* self)
     {
-        // The message text of a logic_error is the string block stored 12 bytes into the object.
-        sbyte* result = BlockText((BasicString*)((nint)self + 12));
+        // The message text of a logic_error is the string stored 12 bytes into the object.
+        sbyte* result = StringText((BasicString*)((nint)self + 12));
         return result;
     }
 
@@ -1750,7 +1750,7 @@ internal partial class Module1
 
     internal unsafe static sbyte* GetItemId(CItem* self)
     {
-        sbyte* result = BlockText((BasicString*)((nint)self + 48));
+        sbyte* result = StringText((BasicString*)((nint)self + 48));
         return result;
     }
 
@@ -2282,61 +2282,61 @@ internal partial class Module1
 
     internal unsafe static void ReleaseBrowserNames(CHierBrowser* self)
     {
-        DestroyBlockVector((Native.BlockVector*)((nint)self + 84));
+        DestroyStringVector((Native.StringVector*)((nint)self + 84));
     }
 
-    internal unsafe static Native.BlockIterator* BlocksBegin(Native.BlockVector* self, Native.BlockIterator* iterator)
+    internal unsafe static Native.StringIterator* StringsBegin(Native.StringVector* self, Native.StringIterator* iterator)
     {
-        ConstructBlockIterator(iterator, (BasicString*)(*(int*)((nint)self + 12)), (Native._Container_base_aux*)self);
-        Native.BlockIterator* result = iterator;
+        ConstructStringIterator(iterator, (BasicString*)(*(int*)((nint)self + 12)), (Native._Container_base_aux*)self);
+        Native.StringIterator* result = iterator;
         return result;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal unsafe static bool BlocksEmpty(Native.BlockVector* self)
+    internal unsafe static bool StringsEmpty(Native.StringVector* self)
     {
-        bool result = BlockCount(self) == 0;
+        bool result = StringCount(self) == 0;
         return result;
     }
 
-    internal unsafe static void DestroyBlockHolder(Native.BlockHolder* self)
+    internal unsafe static void DestroyStringHolder(Native.StringHolder* self)
     {
-        DestroyBlockHolderBase((Native.BlockHolderBase*)self);
+        DestroyStringHolderBase((Native.StringHolderBase*)self);
     }
 
-    internal unsafe static Native.StringAllocator* ConstructBlockAllocator(Native.StringAllocator* self)
+    internal unsafe static Native.StringAllocator* ConstructStringAllocator(Native.StringAllocator* self)
     {
         return self;
     }
 
     [SpecialName]
-    internal unsafe static Native.StringAllocator* ConstructBlockAllocator(Native.StringAllocator* self, Native.StringAllocator* other)
+    internal unsafe static Native.StringAllocator* ConstructStringAllocator(Native.StringAllocator* self, Native.StringAllocator* other)
     {
         return self;
     }
 
-    internal unsafe static uint BlockCapacity(Native.BlockVector* self)
+    internal unsafe static uint StringCapacity(Native.StringVector* self)
     {
-        // Block elements are 28 bytes, so byte spans are divided by 28 rather than shifted.
+        // String elements are 28 bytes, so byte spans are divided by 28 rather than shifted.
         uint result = (uint)((*(int*)((nint)self + 12) != 0) ? ((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) / 28) : 0);
         return result;
     }
 
-    internal unsafe static Native.BlockIterator* BlocksEnd(Native.BlockVector* self, Native.BlockIterator* iterator)
+    internal unsafe static Native.StringIterator* StringsEnd(Native.StringVector* self, Native.StringIterator* iterator)
     {
-        ConstructBlockIterator(iterator, (BasicString*)(*(int*)((nint)self + 16)), (Native._Container_base_aux*)self);
-        Native.BlockIterator* result = iterator;
+        ConstructStringIterator(iterator, (BasicString*)(*(int*)((nint)self + 16)), (Native._Container_base_aux*)self);
+        Native.StringIterator* result = iterator;
         return result;
     }
 
-    internal unsafe static uint BlockCount(Native.BlockVector* self)
+    internal unsafe static uint StringCount(Native.StringVector* self)
     {
         uint result = (uint)((*(int*)((nint)self + 16) - *(int*)((nint)self + 12)) / 28);
         return result;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal unsafe static bool AllocateBlocks(Native.BlockVector* self, uint _Capacity)
+    internal unsafe static bool AllocateStrings(Native.StringVector* self, uint _Capacity)
     {
         *(int*)((nint)self + 12) = 0;
         *(int*)((nint)self + 16) = 0;
@@ -2348,13 +2348,13 @@ internal partial class Module1
         }
         else
         {
-            if (BlockMaxSize(self) < _Capacity)
+            if (StringMaxSize(self) < _Capacity)
             {
-                ThrowBlocksTooLong();
+                ThrowStringsTooLong();
             }
             else
             {
-                *(int*)((nint)self + 12) = (int)AllocateBlockStorage((Native.StringAllocator*)((nint)self + 8), _Capacity);
+                *(int*)((nint)self + 12) = (int)AllocateStringStorage((Native.StringAllocator*)((nint)self + 8), _Capacity);
                 *(int*)((nint)self + 16) = *(int*)((nint)self + 12);
                 *(int*)((nint)self + 20) = *(int*)((nint)self + 12) + (int)_Capacity * 28;
             }
@@ -2363,62 +2363,62 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static void DestroyBlockRange(Native.BlockVector* self, BasicString* _First, BasicString* _Last)
+    internal unsafe static void DestroyStringRange(Native.StringVector* self, BasicString* _First, BasicString* _Last)
     {
-        DestroyBlocks(_First, _Last, (Native.StringAllocator*)((nint)self + 8), BlockPointerCategory(&_First, &_Last));
+        DestroyStrings(_First, _Last, (Native.StringAllocator*)((nint)self + 8), StringPointerCategory(&_First, &_Last));
     }
 
-    internal unsafe static void TidyBlocks(Native.BlockVector* self)
+    internal unsafe static void TidyStrings(Native.StringVector* self)
     {
         if (*(int*)((nint)self + 12) != 0)
         {
-            DestroyBlockRange(self, (BasicString*)(*(int*)((nint)self + 12)), (BasicString*)(*(int*)((nint)self + 16)));
-            DeallocateBlocks((Native.StringAllocator*)((nint)self + 8), (BasicString*)(*(int*)((nint)self + 12)), (uint)((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) / 28));
+            DestroyStringRange(self, (BasicString*)(*(int*)((nint)self + 12)), (BasicString*)(*(int*)((nint)self + 16)));
+            DeallocateStrings((Native.StringAllocator*)((nint)self + 8), (BasicString*)(*(int*)((nint)self + 12)), (uint)((*(int*)((nint)self + 20) - *(int*)((nint)self + 12)) / 28));
         }
         *(int*)((nint)self + 12) = 0;
         *(int*)((nint)self + 16) = 0;
         *(int*)((nint)self + 20) = 0;
     }
 
-    internal unsafe static BasicString* FillBlocks(Native.BlockVector* self, BasicString* _Ptr, uint _Count, BasicString* _Val)
+    internal unsafe static BasicString* FillStrings(Native.StringVector* self, BasicString* _Ptr, uint _Count, BasicString* _Val)
     {
-        FillBlocksUnchecked(_Ptr, _Count, _Val, (Native.StringAllocator*)((nint)self + 8));
+        FillStringsUnchecked(_Ptr, _Count, _Val, (Native.StringAllocator*)((nint)self + 8));
         BasicString* result = (BasicString*)((nint)_Ptr + (int)(_Count * 28u));
         return result;
     }
 
-    internal unsafe static Native.BlockIterator* ConstructBlockIterator(Native.BlockIterator* self, BasicString* _Ptr, Native._Container_base_aux* _Pvector)
+    internal unsafe static Native.StringIterator* ConstructStringIterator(Native.StringIterator* self, BasicString* _Ptr, Native._Container_base_aux* _Pvector)
     {
-        ConstructBlockConstIterator((Native.BlockConstIterator*)self, _Ptr, _Pvector);
+        ConstructStringConstIterator((Native.StringConstIterator*)self, _Ptr, _Pvector);
         return self;
     }
 
-    internal unsafe static BasicString* DerefBlockIterator(Native.BlockIterator* self)
+    internal unsafe static BasicString* DerefStringIterator(Native.StringIterator* self)
     {
-        BasicString* result = DerefBlockConstIterator((Native.BlockConstIterator*)self);
+        BasicString* result = DerefStringConstIterator((Native.StringConstIterator*)self);
         return result;
     }
 
-    internal unsafe static void DeallocateBlocks(Native.StringAllocator* self, BasicString* _Ptr, uint count)
+    internal unsafe static void DeallocateStrings(Native.StringAllocator* self, BasicString* _Ptr, uint count)
     {
         delete((void*)_Ptr);
     }
 
-    internal unsafe static BasicString* AllocateBlockStorage(Native.StringAllocator* self, uint _Count)
+    internal unsafe static BasicString* AllocateStringStorage(Native.StringAllocator* self, uint _Count)
     {
-        BasicString* result = AllocateBlockArray(_Count, 0);
+        BasicString* result = AllocateStringBlock(_Count, 0);
         return result;
     }
 
-    internal unsafe static uint BlockMaxSize(Native.BlockVector* self)
+    internal unsafe static uint StringMaxSize(Native.StringVector* self)
     {
-        uint result = BlockAllocatorMaxSize((Native.StringAllocator*)((nint)self + 8));
+        uint result = StringAllocatorMaxSize((Native.StringAllocator*)((nint)self + 8));
         return result;
     }
 
-    internal unsafe static Native.BlockConstIterator* ConstructBlockConstIterator(Native.BlockConstIterator* self, BasicString* _Ptr, Native._Container_base_aux* _Pvector)
+    internal unsafe static Native.StringConstIterator* ConstructStringConstIterator(Native.StringConstIterator* self, BasicString* _Ptr, Native._Container_base_aux* _Pvector)
     {
-        ConstructBlockIteratorBase((Native.BlockIteratorBase*)self);
+        ConstructStringIteratorBase((Native.StringIteratorBase*)self);
         if (_Pvector == null || (uint)(*(int*)((nint)_Pvector + 12)) > (nuint)_Ptr || (nuint)_Ptr > (uint)(*(int*)((nint)_Pvector + 16)))
         {
             _invalid_parameter_noinfo();
@@ -2428,7 +2428,7 @@ internal partial class Module1
         return self;
     }
 
-    internal unsafe static BasicString* DerefBlockConstIterator(Native.BlockConstIterator* self)
+    internal unsafe static BasicString* DerefStringConstIterator(Native.StringConstIterator* self)
     {
         if (!HasContainer((Native._Iterator_base_aux*)self))
         {
@@ -2442,7 +2442,7 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static int BlockIteratorDistance(Native.BlockConstIterator* self, Native.BlockConstIterator* _Right)
+    internal unsafe static int StringIteratorDistance(Native.StringConstIterator* self, Native.StringConstIterator* _Right)
     {
         if (!HasContainer((Native._Iterator_base_aux*)self) || !SameContainer((Native._Iterator_base_aux*)self, (Native._Iterator_base_aux*)_Right))
         {
@@ -2453,25 +2453,25 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal unsafe static bool BlockIteratorsDiffer(Native.BlockConstIterator* self, Native.BlockConstIterator* _Right)
+    internal unsafe static bool StringIteratorsDiffer(Native.StringConstIterator* self, Native.StringConstIterator* _Right)
     {
-        bool result = !BlockIteratorsEqual(self, _Right);
+        bool result = !StringIteratorsEqual(self, _Right);
         return result;
     }
 
-    internal unsafe static Native.BlockIteratorBase* ConstructBlockIteratorBase(Native.BlockIteratorBase* self)
+    internal unsafe static Native.StringIteratorBase* ConstructStringIteratorBase(Native.StringIteratorBase* self)
     {
-        ConstructBlockIteratorCore((Native.BlockIteratorCore*)self);
+        ConstructStringIteratorCore((Native.StringIteratorCore*)self);
         return self;
     }
 
-    internal unsafe static Native.BlockIteratorCore* ConstructBlockIteratorCore(Native.BlockIteratorCore* self)
+    internal unsafe static Native.StringIteratorCore* ConstructStringIteratorCore(Native.StringIteratorCore* self)
     {
         ConstructIteratorBase((Native._Iterator_base_aux*)self);
         return self;
     }
 
-    internal unsafe static uint BlockAllocatorMaxSize(Native.StringAllocator* self)
+    internal unsafe static uint StringAllocatorMaxSize(Native.StringAllocator* self)
     {
         // 153391689 * 28 = 4294967292, the largest count whose 28-byte elements still fit in 32
         // bits.
@@ -2481,15 +2481,15 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static Native.BlockIterator* AdvanceBlockIterator(Native.BlockIterator* self, int _Off)
+    internal unsafe static Native.StringIterator* AdvanceStringIterator(Native.StringIterator* self, int _Off)
     {
-        AdvanceBlockConstIterator((Native.BlockConstIterator*)self, _Off);
-        Native.BlockIterator* result = self;
+        AdvanceStringConstIterator((Native.StringConstIterator*)self, _Off);
+        Native.StringIterator* result = self;
         return result;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal unsafe static bool BlockIteratorsEqual(Native.BlockConstIterator* self, Native.BlockConstIterator* _Right)
+    internal unsafe static bool StringIteratorsEqual(Native.StringConstIterator* self, Native.StringConstIterator* _Right)
     {
         if (!HasContainer((Native._Iterator_base_aux*)self) || !SameContainer((Native._Iterator_base_aux*)self, (Native._Iterator_base_aux*)_Right))
         {
@@ -2499,7 +2499,7 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static Native.BlockConstIterator* AdvanceBlockConstIterator(Native.BlockConstIterator* self, int _Off)
+    internal unsafe static Native.StringConstIterator* AdvanceStringConstIterator(Native.StringConstIterator* self, int _Off)
     {
         if (!HasContainer((Native._Iterator_base_aux*)self))
         {
@@ -2510,86 +2510,86 @@ internal partial class Module1
             _invalid_parameter_noinfo();
         }
         *(int*)((nint)self + 4) = *(int*)((nint)self + 4) + _Off * 28;
-        Native.BlockConstIterator* result = self;
+        Native.StringConstIterator* result = self;
         return result;
     }
 
-    internal unsafe static BasicString* CopyBlocks(Native.BlockVector* self, BasicString* _First, BasicString* _Last, BasicString* _Ptr)
+    internal unsafe static BasicString* CopyStrings(Native.StringVector* self, BasicString* _First, BasicString* _Last, BasicString* _Ptr)
     {
-        BasicString* result = CopyBlocksUnchecked(_First, _Last, _Ptr, (Native.StringAllocator*)((nint)self + 8));
+        BasicString* result = CopyStringsUnchecked(_First, _Last, _Ptr, (Native.StringAllocator*)((nint)self + 8));
         return result;
     }
 
-    internal unsafe static Native.AuxAllocator* ConvertBlockAllocator(Native.AuxAllocator* self, Native.StringAllocator* other)
+    internal unsafe static Native.AuxAllocator* ConvertStringAllocator(Native.AuxAllocator* self, Native.StringAllocator* other)
     {
         return self;
     }
 
-    internal unsafe static BasicString* UncheckedBlockPointer(BasicString** _It)
+    internal unsafe static BasicString* UncheckedStringPointer(BasicString** _It)
     {
-        BasicString* result = UncheckedBlockPointer(_It, default(Native._Unchanged_checked_iterator_base_type_tag));
+        BasicString* result = UncheckedStringPointer(_It, default(Native._Unchanged_checked_iterator_base_type_tag));
         return result;
     }
 
-    internal unsafe static Native.random_access_iterator_tag* BlockIteratorCategory(Native.random_access_iterator_tag* self, BasicString** first, BasicString** last)
+    internal unsafe static Native.random_access_iterator_tag* StringIteratorCategory(Native.random_access_iterator_tag* self, BasicString** first, BasicString** last)
     {
         Native.random_access_iterator_tag* result = self;
         return result;
     }
 
-    internal unsafe static Native._Nonscalar_ptr_iterator_tag BlockPointerCategory(BasicString** first, BasicString** last)
+    internal unsafe static Native._Nonscalar_ptr_iterator_tag StringPointerCategory(BasicString** first, BasicString** last)
     {
         return default(Native._Nonscalar_ptr_iterator_tag);
     }
 
     /// <summary>
-    /// Blocks own storage, so each one is destroyed in turn, 28 bytes apart. Unlike the pointer
+    /// Strings own storage, so each one is destroyed in turn, 28 bytes apart. Unlike the pointer
     /// vectors, this step does real work.
     /// </summary>
-    internal unsafe static void DestroyBlocks(BasicString* _First, BasicString* _Last, Native.StringAllocator* _Al, Native._Nonscalar_ptr_iterator_tag pointerTag)
+    internal unsafe static void DestroyStrings(BasicString* _First, BasicString* _Last, Native.StringAllocator* _Al, Native._Nonscalar_ptr_iterator_tag pointerTag)
     {
         while ((nint)_First != (nint)_Last)
         {
-            DestroyBlockAt(_Al, _First);
+            DestroyStringAt(_Al, _First);
             _First = (BasicString*)((nint)_First + 28);
         }
     }
 
-    internal unsafe static void FillBlockRange(BasicString* _First, BasicString* _Last, BasicString* _Val)
+    internal unsafe static void FillStringRange(BasicString* _First, BasicString* _Last, BasicString* _Val)
     {
         while ((nint)_First != (nint)_Last)
         {
-            AssignBlock(_First, _Val);
+            AssignString(_First, _Val);
             _First = (BasicString*)((nint)_First + 28);
         }
     }
 
-    internal unsafe static Native._Swap_move_tag BlockMoveCategory(BasicString** first)
+    internal unsafe static Native._Swap_move_tag StringMoveCategory(BasicString** first)
     {
         return default(Native._Swap_move_tag);
     }
 
-    internal unsafe static void ConstructBlockAt(Native.StringAllocator* self, BasicString* _Ptr, BasicString* _Val)
+    internal unsafe static void ConstructStringAt(Native.StringAllocator* self, BasicString* _Ptr, BasicString* _Val)
     {
-        ConstructBlockCopy(_Ptr, _Val);
+        ConstructStringCopy(_Ptr, _Val);
     }
 
-    internal unsafe static void DestroyBlockAt(Native.StringAllocator* self, BasicString* _Ptr)
+    internal unsafe static void DestroyStringAt(Native.StringAllocator* self, BasicString* _Ptr)
     {
-        DestroyBlockObject(_Ptr);
+        DestroyStringObject(_Ptr);
     }
 
-    internal unsafe static BasicString* UncheckedBlockPointer(BasicString** _It, Native._Unchanged_checked_iterator_base_type_tag checkedTag)
+    internal unsafe static BasicString* UncheckedStringPointer(BasicString** _It, Native._Unchanged_checked_iterator_base_type_tag checkedTag)
     {
         BasicString* result = (BasicString*)(*(int*)_It);
         return result;
     }
 
-    internal unsafe static BasicString* CopyBlocksForward(BasicString* _First, BasicString* _Last, BasicString* _Dest, Native.forward_iterator_tag iteratorTag, Native._Nonscalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
+    internal unsafe static BasicString* CopyStringsForward(BasicString* _First, BasicString* _Last, BasicString* _Dest, Native.forward_iterator_tag iteratorTag, Native._Nonscalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
         while ((nint)_First != (nint)_Last)
         {
-            AssignBlock(_Dest, _First);
+            AssignString(_Dest, _First);
             _Dest = (BasicString*)((nint)_Dest + 28);
             _First = (BasicString*)((nint)_First + 28);
         }
@@ -2599,32 +2599,32 @@ internal partial class Module1
 
     /// <summary>
     /// Works from the back, swapping instead of copying, so a range moved toward higher addresses
-    /// never overwrites a block before it is read. Returns the new start of the moved range.
+    /// never overwrites a string before it is read. Returns the new start of the moved range.
     /// </summary>
-    internal unsafe static BasicString* MoveBlocksBackward(BasicString* _First, BasicString* _Last, BasicString* _Dest, Native.forward_iterator_tag iteratorTag, Native._Swap_move_tag moveTag, Native._Range_checked_iterator_tag checkedTag)
+    internal unsafe static BasicString* MoveStringsBackward(BasicString* _First, BasicString* _Last, BasicString* _Dest, Native.forward_iterator_tag iteratorTag, Native._Swap_move_tag moveTag, Native._Range_checked_iterator_tag checkedTag)
     {
         while ((nint)_First != (nint)_Last)
         {
             _Last = (BasicString*)((nint)_Last - 28);
             _Dest = (BasicString*)((nint)_Dest - 28);
-            SwapBlocks(_Dest, _Last);
+            SwapStrings(_Dest, _Last);
         }
         BasicString* result = _Dest;
         return result;
     }
 
-    internal unsafe static void DestroyBlockObject(BasicString* _Ptr)
+    internal unsafe static void DestroyStringObject(BasicString* _Ptr)
     {
-        DeleteBlock(_Ptr, 0u);
+        DeleteString(_Ptr, 0u);
     }
 
     /// <summary>
-    /// Bit 1 of flags frees the memory after destroying the block. The in-place destroy paths pass
+    /// Bit 1 of flags frees the memory after destroying the string. The in-place destroy paths pass
     /// 0.
     /// </summary>
-    internal unsafe static void* DeleteBlock(BasicString* self, uint flags)
+    internal unsafe static void* DeleteString(BasicString* self, uint flags)
     {
-        DestroyBlock(self);
+        DestroyString(self);
         if ((flags & 1) != 0)
         {
             delete((void*)self);
@@ -2633,14 +2633,14 @@ internal partial class Module1
         return result;
     }
 
-    internal unsafe static void SwapBlocks(BasicString* _Left, BasicString* _Right)
+    internal unsafe static void SwapStrings(BasicString* _Left, BasicString* _Right)
     {
-        SwapBlockValues(_Left, _Right);
+        SwapStringValues(_Left, _Right);
     }
 
-    internal unsafe static void SwapBlockValues(BasicString* _Left, BasicString* _Right)
+    internal unsafe static void SwapStringValues(BasicString* _Left, BasicString* _Right)
     {
-        SwapBlock(_Left, _Right);
+        SwapString(_Left, _Right);
     }
 
     internal unsafe static _variant_t* CopyVariant(_variant_t* self, tagVARIANT* varSrc)
@@ -2784,14 +2784,14 @@ internal partial class Module1
     }
 
     /// <summary>
-    /// Copies the data pointer, the name block at offset 28, and the four link fields at offsets 8
+    /// Copies the data pointer, the name string at offset 28, and the four link fields at offsets 8
     /// to 24, plus the field at 24. The copy keeps the same links as the original, so it does not
     /// become a separate subtree.
     /// </summary>
     internal unsafe static CItemNode* CopyItemNode(CItemNode* self, CItemNode* other)
     {
         *(int*)((nint)self + 4) = *(int*)((nint)other + 4);
-        AssignBlock((BasicString*)((nint)self + 28), (BasicString*)((nint)other + 28));
+        AssignString((BasicString*)((nint)self + 28), (BasicString*)((nint)other + 28));
         *(int*)((nint)self + 8) = *(int*)((nint)other + 8);
         *(int*)((nint)self + 12) = *(int*)((nint)other + 12);
         *(int*)((nint)self + 16) = *(int*)((nint)other + 16);
@@ -2945,7 +2945,7 @@ internal partial class Module1
         CItemNode* ptr3 = ptr;
         while (ptr3 != null)
         {
-            if (CompareBlock((BasicString*)((nint)ptr3 + 28), pszNodeName) == 0)
+            if (CompareString((BasicString*)((nint)ptr3 + 28), pszNodeName) == 0)
             {
                 return ptr3;
             }
@@ -2953,7 +2953,7 @@ internal partial class Module1
         }
         for (ptr3 = (CItemNode*)(*(int*)((nint)ptr + 16)); ptr3 != null; ptr3 = (CItemNode*)(*(int*)((nint)ptr3 + 16)))
         {
-            if (CompareBlock((BasicString*)((nint)ptr3 + 28), pszNodeName) == 0)
+            if (CompareString((BasicString*)((nint)ptr3 + 28), pszNodeName) == 0)
             {
                 return ptr3;
             }
@@ -2999,11 +2999,11 @@ internal partial class Module1
         }
     }
 
-    internal unsafe static BasicString* BlockAt(Native.BlockVector* self, uint _Pos)
+    internal unsafe static BasicString* StringAt(Native.StringVector* self, uint _Pos)
     {
         // Out-of-range positions are reported. The element address is first plus position times
         // 28.
-        if (_Pos >= BlockCount(self))
+        if (_Pos >= StringCount(self))
         {
             _invalid_parameter_noinfo();
         }
@@ -3112,7 +3112,7 @@ internal partial class Module1
     [return: MarshalAs(UnmanagedType.U1)]
     internal unsafe static bool CompareKeys(Native.KeyCompare* self, BasicString* _Left, BasicString* _Right)
     {
-        bool result = BlockLess(_Left, _Right);
+        bool result = StringLess(_Left, _Right);
         return result;
     }
 
@@ -3373,20 +3373,20 @@ internal partial class Module1
 
     internal unsafe static COPCServer.ITEM_ATTRIBUTES* ConstructItemAttributes(COPCServer.ITEM_ATTRIBUTES* self)
     {
-        ConstructBlock((BasicString*)((nint)self + 8));
+        ConstructString((BasicString*)((nint)self + 8));
         return self;
     }
 
     internal unsafe static void DestroyItemAttributes(COPCServer.ITEM_ATTRIBUTES* self)
     {
-        DestroyBlock((BasicString*)((nint)self + 8));
+        DestroyString((BasicString*)((nint)self + 8));
     }
 
     internal unsafe static COPCServer.ITEM_ATTRIBUTES* AssignItemAttributes(COPCServer.ITEM_ATTRIBUTES* self, COPCServer.ITEM_ATTRIBUTES* other)
     {
         *(ushort*)self = *(ushort*)other;
         *(int*)((nint)self + 4) = *(int*)((nint)other + 4);
-        AssignBlock((BasicString*)((nint)self + 8), (BasicString*)((nint)other + 8));
+        AssignString((BasicString*)((nint)self + 8), (BasicString*)((nint)other + 8));
         COPCServer.ITEM_ATTRIBUTES* result = self;
         return result;
     }
@@ -3603,7 +3603,7 @@ internal partial class Module1
     {
         *(ushort*)self = *(ushort*)other;
         *(int*)((nint)self + 4) = *(int*)((nint)other + 4);
-        ConstructBlock((BasicString*)((nint)self + 8), (BasicString*)((nint)other + 8));
+        ConstructString((BasicString*)((nint)self + 8), (BasicString*)((nint)other + 8));
         return self;
     }
 
@@ -4037,7 +4037,7 @@ internal partial class Module1
 
     internal unsafe static void DestroyVariable(APIDymosim.VariableDescription* self)
     {
-        DestroyBlock((BasicString*)self);
+        DestroyString((BasicString*)self);
     }
 
     internal unsafe static void ConstructVariableAt(Native.VariableAllocator* self, APIDymosim.VariableDescription* _Ptr, APIDymosim.VariableDescription* _Val)

@@ -270,7 +270,7 @@ internal static class Native
 
     [StructLayout(LayoutKind.Sequential, Size = 24)]
     [NativeCppClass]
-    internal struct BlockVector { }
+    internal struct StringVector { }
 
     [StructLayout(LayoutKind.Sequential, Size = 24)]
     [NativeCppClass]
@@ -326,27 +326,27 @@ internal static class Native
 
     [StructLayout(LayoutKind.Sequential, Size = 8)]
     [NativeCppClass]
-    internal struct BlockIterator { }
+    internal struct StringIterator { }
 
     [StructLayout(LayoutKind.Sequential, Size = 8)]
     [NativeCppClass]
-    internal struct BlockConstIterator { }
+    internal struct StringConstIterator { }
 
     [StructLayout(LayoutKind.Sequential, Size = 4)]
     [NativeCppClass]
-    internal struct BlockIteratorBase { }
+    internal struct StringIteratorBase { }
 
     [StructLayout(LayoutKind.Sequential, Size = 4)]
     [NativeCppClass]
-    internal struct BlockIteratorCore { }
+    internal struct StringIteratorCore { }
 
     [StructLayout(LayoutKind.Sequential, Size = 24)]
     [NativeCppClass]
-    internal struct BlockHolder { }
+    internal struct StringHolder { }
 
     [StructLayout(LayoutKind.Sequential, Size = 24)]
     [NativeCppClass]
-    internal struct BlockHolderBase { }
+    internal struct StringHolderBase { }
 
     [StructLayout(LayoutKind.Sequential, Size = 8)]
     [NativeCppClass]

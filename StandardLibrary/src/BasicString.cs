@@ -13,7 +13,7 @@ internal unsafe struct BasicString
         *(int*)((nint)dest + 20) = 15;
         *(int*)((nint)dest + 16) = 0;
         *(sbyte*)dest = 0;
-        Module1.AssignBlockPart(dest, src, 0u, uint.MaxValue);
+        Module1.AssignStringPart(dest, src, 0u, uint.MaxValue);
     }
 
     [System.Runtime.CompilerServices.SpecialName]
