@@ -1667,7 +1667,7 @@ internal partial class Module1
         switch (vtSrc)
         {
         default:
-            _com_issue_error(-2147024809);
+            _com_issue_error(E_INVALIDARG);
             break;
         case 5:
         case 7:
@@ -2679,7 +2679,7 @@ internal partial class Module1
             case 12:
             case 15:
             default:
-                _com_issue_error(-2147024809);
+                _com_issue_error(E_INVALIDARG);
                 result = false;
                 break;
             // Empty and null variants carry no value, so a matching type is enough.
