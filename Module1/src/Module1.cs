@@ -697,9 +697,9 @@ internal partial class Module1
                 // The decrement is read before the app exit callback runs. The domain that takes
                 // the count to zero is the last one, and it alone finalizes the module after its
                 // callbacks.
-                bool flag = Interlocked.Decrement(ref domainCount) == 0;
+                bool lastDomain = Interlocked.Decrement(ref domainCount) == 0;
                 _app_exit_callback();
-                if (flag)
+                if (lastDomain)
                 {
                     FinalizeModule();
                 }
@@ -718,11 +718,9 @@ internal partial class Module1
     {
         try
         {
-            int value = 0;
-            value = Interlocked.Decrement(ref domainCount);
-            bool flag = value == 0;
+            bool lastDomain = Interlocked.Decrement(ref domainCount) == 0;
             RunAppExitCallback();
-            if (flag)
+            if (lastDomain)
             {
                 FinalizeModule();
             }
@@ -745,13 +743,13 @@ internal partial class Module1
     [DebuggerStepThrough]
     internal unsafe static void ConstructModule(CrtDetails.LanguageSupport* self)
     {
-        bool flag = false;
+        bool countRaised = false;
         RuntimeHelpers.PrepareConstrainedRegions();
         try
         {
             SetRootText((StringRoot*)self, "The C++ module failed to load.\n");
             // The increment sits in the finally of an empty try inside a constrained region. The
-            // count change and the flag that records it then cannot be split by an asynchronous
+            // count change and the countRaised that records it then cannot be split by an asynchronous
             // abort, and cleanup decrements only when the increment really happened.
             RuntimeHelpers.PrepareConstrainedRegions();
             try
@@ -760,7 +758,7 @@ internal partial class Module1
             finally
             {
                 Interlocked.Increment(ref domainCount);
-                flag = true;
+                countRaised = true;
             }
             InitializeModuleParts(self);
         }
@@ -768,7 +766,7 @@ internal partial class Module1
         {
             // Cleanup only when the domain count was raised. Otherwise the count would be
             // decremented below what was taken.
-            if (flag)
+            if (countRaised)
             {
                 CleanupAfterFailure(self, exception);
             }
@@ -776,7 +774,7 @@ internal partial class Module1
         }
         catch
         {
-            if (flag)
+            if (countRaised)
             {
                 CleanupAfterFailure(self, null);
             }
@@ -842,8 +840,7 @@ internal partial class Module1
     {
         // A null managedHandle means no handle has been made yet, and callers get null rather than
         // a handle built from zero.
-        void* ptr = managedHandle;
-        if (ptr != null)
+        if (managedHandle != null)
         {
             System.IntPtr valRef = new System.IntPtr(managedHandle);
             return (System.ValueType)System.Runtime.InteropServices.GCHandle.FromIntPtr(valRef);
@@ -915,9 +912,8 @@ internal partial class Module1
     [DebuggerStepThrough]
     internal static void ReleaseHandle()
     {
-        int num = handleDepth - 1;
-        handleDepth = num;
-        if (num == 0)
+        handleDepth--;
+        if (handleDepth == 0)
         {
             FreeManagedHandle();
         }
@@ -931,10 +927,8 @@ internal partial class Module1
     [DebuggerStepThrough]
     internal unsafe static int _initatexit_m()
     {
-        bool flag = AcquireHandle();
-        bool flag2 = true;
         int result = 0;
-        if (flag == flag2)
+        if (AcquireHandle())
         {
             System.IntPtr intPtr = System.Runtime.InteropServices.Marshal.AllocHGlobal(128);
             exitListBegin = (delegate*<void>*)_encode_pointer(intPtr.ToPointer());
@@ -952,9 +946,7 @@ internal partial class Module1
     [DebuggerStepThrough]
     internal unsafe static int _initatexit_app_domain()
     {
-        bool flag = AcquireHandle();
-        bool flag2 = true;
-        if (flag == flag2)
+        if (AcquireHandle())
         {
             System.IntPtr intPtr = System.Runtime.InteropServices.Marshal.AllocHGlobal(128);
             __onexitbegin_app_domain = (delegate*<void>*)_encode_pointer(intPtr.ToPointer());
@@ -1381,10 +1373,8 @@ internal partial class Module1
     {
         // 1073741823 is 2^30 - 1, so a count this high times the 4-byte slot size still fits in 32
         // bits: 1073741823 * 4 = 4294967292. The zero guard keeps the result at least 1.
-        uint num = 1073741823;
-        uint num2 = ((0 < num) ? num : 1);
-        uint result = num2;
-        return result;
+        uint count = 1073741823;
+        return (0 < count) ? count : 1;
     }
 
     internal unsafe static Native._Aux_cont* AllocateAux(Native.AuxAllocator* self, uint _Count)
@@ -1446,17 +1436,17 @@ internal partial class Module1
     /// </summary>
     internal unsafe static CItem** CopyItemsForward(CItem** _First, CItem** _Last, CItem** _Dest, Native.random_access_iterator_tag iteratorTag, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
-        int num = (int)((nint)_Last - (nint)_First >> 2);
+        int count = (int)((nint)_Last - (nint)_First >> 2);
         CItem** result;
-        CItem** num2 = (CItem**)((nint)_Dest + num * 4);
-        if (num > 0)
+        CItem** destEnd = (CItem**)((nint)_Dest + count * 4);
+        if (count > 0)
         {
-            memmove_s((void*)_Dest, (uint)(num * 4), (void*)_First, (uint)(num * 4));
-            result = num2;
+            memmove_s((void*)_Dest, (uint)(count * 4), (void*)_First, (uint)(count * 4));
+            result = destEnd;
         }
         else
         {
-            result = num2;
+            result = destEnd;
         }
         return result;
     }
@@ -1553,22 +1543,19 @@ internal partial class Module1
     /// </summary>
     internal unsafe static uint ReleaseBstrData(_bstr_t.Data_t* self)
     {
-        int value = 0;
-        value = InterlockedDecrement((int*)((nint)self + 8));
-        uint num = (uint)value;
+        uint refCount = (uint)InterlockedDecrement((int*)((nint)self + 8));
         uint result;
-        if (num == 0)
+        if (refCount == 0)
         {
-            _bstr_t.Data_t* ptr2 = self;
-            if (ptr2 != null)
+            if (self != null)
             {
-                DestroyBstrData(ptr2, 1u);
+                DestroyBstrData(self, 1u);
             }
-            result = num;
+            result = refCount;
         }
         else
         {
-            result = num;
+            result = refCount;
         }
         return result;
     }
@@ -1694,14 +1681,14 @@ internal partial class Module1
     internal unsafe static _variant_t* ConstructVariant(_variant_t* self, _bstr_t* bstrSrc)
     {
         *(short*)self = 8;
-        ushort* num = GetWideStringRef(bstrSrc);
-        if (num == null)
+        ushort* text = GetWideStringRef(bstrSrc);
+        if (text == null)
         {
             *(int*)((nint)self + 8) = 0;
         }
         else
         {
-            *(int*)((nint)self + 8) = (int)SysAllocStringByteLen((sbyte*)num, SysStringByteLen(num));
+            *(int*)((nint)self + 8) = (int)SysAllocStringByteLen((sbyte*)text, SysStringByteLen(text));
             if (*(int*)((nint)self + 8) == 0)
             {
                 _com_issue_error(-2147024882);
@@ -2093,10 +2080,8 @@ internal partial class Module1
 
     internal unsafe static uint ControlAllocatorMaxSize(Native.ControlItemAllocator* self)
     {
-        uint num = 1073741823;
-        uint num2 = ((0 < num) ? num : 1);
-        uint result = num2;
-        return result;
+        uint count = 1073741823;
+        return (0 < count) ? count : 1;
     }
 
     internal unsafe static Native.ControlItemIterator* AdvanceControlItemIterator(Native.ControlItemIterator* self, int _Off)
@@ -2192,13 +2177,13 @@ internal partial class Module1
     /// </summary>
     internal unsafe static CControlItem** CopyControlItemsBackward(CControlItem** _First, CControlItem** _Last, CControlItem** _Dest, Native.random_access_iterator_tag iteratorTag, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
-        int num = (int)((nint)_Last - (nint)_First >> 2);
-        CControlItem** num2 = (CControlItem**)((nint)_Dest - num * 4);
-        if (num > 0)
+        int count = (int)((nint)_Last - (nint)_First >> 2);
+        CControlItem** destStart = (CControlItem**)((nint)_Dest - count * 4);
+        if (count > 0)
         {
-            memmove_s((void*)num2, (uint)(num * 4), (void*)_First, (uint)(num * 4));
+            memmove_s((void*)destStart, (uint)(count * 4), (void*)_First, (uint)(count * 4));
         }
-        CControlItem** result = num2;
+        CControlItem** result = destStart;
         return result;
     }
 
@@ -2220,18 +2205,17 @@ internal partial class Module1
 
     internal unsafe static CControlItem** CopyControlItemsForward(CControlItem** _First, CControlItem** _Last, CControlItem** _Dest, Native.ControlItemAllocator* allocator, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
-        uint num = (uint)((int)((nint)_Last - (nint)_First) >> 2);
-        uint num2 = num;
+        uint count = (uint)((int)((nint)_Last - (nint)_First) >> 2);
         CControlItem** result;
-        CControlItem** num3 = (CControlItem**)((nint)_Dest + (int)(num * 4u));
-        if (num2 > 0u)
+        CControlItem** destEnd = (CControlItem**)((nint)_Dest + (int)(count * 4u));
+        if (count > 0u)
         {
-            memmove_s((void*)_Dest, num * 4u, (void*)_First, num * 4u);
-            result = num3;
+            memmove_s((void*)_Dest, count * 4u, (void*)_First, count * 4u);
+            result = destEnd;
         }
         else
         {
-            result = num3;
+            result = destEnd;
         }
         return result;
     }
@@ -2475,10 +2459,8 @@ internal partial class Module1
     {
         // 153391689 * 28 = 4294967292, the largest count whose 28-byte elements still fit in 32
         // bits.
-        uint num = 153391689;
-        uint num2 = ((0 < num) ? num : 1);
-        uint result = num2;
-        return result;
+        uint count = 153391689;
+        return (0 < count) ? count : 1;
     }
 
     internal unsafe static Native.StringIterator* AdvanceStringIterator(Native.StringIterator* self, int _Off)
@@ -2811,25 +2793,24 @@ internal partial class Module1
         CItemNode* result;
         if ((nint)hParent != -65536)
         {
-            CItemNode* ptr = hParent;
-            if (0 != (nint)FindPeerNode(self, pszName, (CItemNode*)(*(int*)((nint)ptr + 20))))
+            if (0 != (nint)FindPeerNode(self, pszName, (CItemNode*)(*(int*)((nint)hParent + 20))))
             {
                 result = null;
             }
             else
             {
-                CItemNode* ptr2;
+                CItemNode* after;
                 if ((nint)hInsertAfter != -65535)
                 {
-                    ptr2 = hInsertAfter;
+                    after = hInsertAfter;
                 }
                 else
                 {
                     // Under a parent, appending goes after the node held at offset 24 of the
                     // parent.
-                    ptr2 = (CItemNode*)(*(int*)((nint)ptr + 24));
+                    after = (CItemNode*)(*(int*)((nint)hParent + 24));
                 }
-                result = InsertChildNode(self, pData, pszName, ptr, ptr2);
+                result = InsertChildNode(self, pData, pszName, hParent, after);
             }
         }
         else if (0 != (nint)FindPeerNode(self, pszName, GetRootNode(self)))
@@ -2838,27 +2819,27 @@ internal partial class Module1
         }
         else
         {
-            CItemNode* ptr3;
+            CItemNode* after;
             if ((nint)hInsertAfter != -65535)
             {
-                ptr3 = hInsertAfter;
+                after = hInsertAfter;
             }
             else if (*(int*)((nint)self + 4) == 0)
             {
                 // An empty tree has no peer to follow.
-                ptr3 = null;
+                after = null;
             }
             else
             {
-                ptr3 = (CItemNode*)(*(int*)((nint)self + 4));
+                after = (CItemNode*)(*(int*)((nint)self + 4));
                 // At root level the last peer is found by walking the next-sibling links at offset
                 // 12.
-                while (*(int*)((nint)ptr3 + 12) != 0)
+                while (*(int*)((nint)after + 12) != 0)
                 {
-                    ptr3 = (CItemNode*)(*(int*)((nint)ptr3 + 12));
+                    after = (CItemNode*)(*(int*)((nint)after + 12));
                 }
             }
-            result = InsertRootNode(self, pData, pszName, ptr3);
+            result = InsertRootNode(self, pData, pszName, after);
         }
         return result;
     }
@@ -2925,8 +2906,8 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void* FindItemData(CItemTree* self, sbyte* pszFQNodeName)
     {
-        CItemNode* ptr = FindNodeByPath(self, pszFQNodeName);
-        void* result = (ptr != null) ? ((void*)(*(int*)((nint)ptr + 4))) : null;
+        CItemNode* node = FindNodeByPath(self, pszFQNodeName);
+        void* result = (node != null) ? ((void*)(*(int*)((nint)node + 4))) : null;
         return result;
     }
 
@@ -2941,21 +2922,20 @@ internal partial class Module1
         {
             return null;
         }
-        CItemNode* ptr = hnPeerNode;
-        CItemNode* ptr3 = ptr;
-        while (ptr3 != null)
+        CItemNode* node = hnPeerNode;
+        while (node != null)
         {
-            if (CompareString((BasicString*)((nint)ptr3 + 28), pszNodeName) == 0)
+            if (CompareString((BasicString*)((nint)node + 28), pszNodeName) == 0)
             {
-                return ptr3;
+                return node;
             }
-            ptr3 = (CItemNode*)(*(int*)((nint)ptr3 + 12));
+            node = (CItemNode*)(*(int*)((nint)node + 12));
         }
-        for (ptr3 = (CItemNode*)(*(int*)((nint)ptr + 16)); ptr3 != null; ptr3 = (CItemNode*)(*(int*)((nint)ptr3 + 16)))
+        for (node = (CItemNode*)(*(int*)((nint)hnPeerNode + 16)); node != null; node = (CItemNode*)(*(int*)((nint)node + 16)))
         {
-            if (CompareString((BasicString*)((nint)ptr3 + 28), pszNodeName) == 0)
+            if (CompareString((BasicString*)((nint)node + 28), pszNodeName) == 0)
             {
-                return ptr3;
+                return node;
             }
         }
         return null;
@@ -2973,29 +2953,27 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int SetCurrentNode(CItemTree* self, CItemNode* hNode)
     {
-        int num = 1;
+        int valid = 1;
         if (ValidateNode(self, hNode) != 0)
         {
-            CItemNode* ptr = hNode;
-            if (ptr == null)
+            if (hNode == null)
             {
-                num = 0;
+                valid = 0;
             }
         }
-        if (num != 0)
+        if (valid != 0)
         {
             *(int*)((nint)self + 8) = (int)hNode;
         }
-        int result = num;
+        int result = valid;
         return result;
     }
 
     internal unsafe static void DisposeNode(CItemTree* self, CItemNode* node, void* data, int flags)
     {
-        CItemNode* ptr = node;
-        if (ptr != null)
+        if (node != null)
         {
-            DeleteItemNode(ptr, 1u);
+            DeleteItemNode(node, 1u);
         }
     }
 
@@ -3135,20 +3113,20 @@ internal partial class Module1
     /// </summary>
     internal unsafe static Native.MapNodes._Node* LowerBound(Native.ItemMap* self, BasicString* _Keyval)
     {
-        Native.MapNodes._Node* num = (Native.MapNodes._Node*)(*(int*)RootOf(self));
-        Native.MapNodes._Node* num2 = (Native.MapNodes._Node*)(*(int*)((nint)self + 24));
+        Native.MapNodes._Node* node = (Native.MapNodes._Node*)(*(int*)RootOf(self));
+        Native.MapNodes._Node* bound = (Native.MapNodes._Node*)(*(int*)((nint)self + 24));
         // The nil flag is the byte at offset 77 of a node. The head and every empty leaf are nil.
-        while (*IsNil(num) == 0)
+        while (*IsNil(node) == 0)
         {
-            if (CompareKeys((Native.KeyCompare*)((nint)self + 8), NodeKey(num), _Keyval))
+            if (CompareKeys((Native.KeyCompare*)((nint)self + 8), NodeKey(node), _Keyval))
             {
-                num = (Native.MapNodes._Node*)(*(int*)RightOf(num));
+                node = (Native.MapNodes._Node*)(*(int*)RightOf(node));
                 continue;
             }
-            num2 = num;
-            num = (Native.MapNodes._Node*)(*(int*)LeftOf(num));
+            bound = node;
+            node = (Native.MapNodes._Node*)(*(int*)LeftOf(node));
         }
-        Native.MapNodes._Node* result = num2;
+        Native.MapNodes._Node* result = bound;
         return result;
     }
 
@@ -3257,13 +3235,13 @@ internal partial class Module1
 
     internal unsafe static CItem** CopyItemsBackward(CItem** _First, CItem** _Last, CItem** _Dest, Native.random_access_iterator_tag iteratorTag, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
-        int num = (int)((nint)_Last - (nint)_First >> 2);
-        CItem** num2 = (CItem**)((nint)_Dest - num * 4);
-        if (num > 0)
+        int count = (int)((nint)_Last - (nint)_First >> 2);
+        CItem** destStart = (CItem**)((nint)_Dest - count * 4);
+        if (count > 0)
         {
-            memmove_s((void*)num2, (uint)(num * 4), (void*)_First, (uint)(num * 4));
+            memmove_s((void*)destStart, (uint)(count * 4), (void*)_First, (uint)(count * 4));
         }
-        CItem** result = num2;
+        CItem** result = destStart;
         return result;
     }
 
@@ -3285,18 +3263,17 @@ internal partial class Module1
 
     internal unsafe static CItem** CopyItemsToDest(CItem** _First, CItem** _Last, CItem** _Dest, Native.ItemAllocator* allocator, Native._Scalar_ptr_iterator_tag pointerTag, Native._Range_checked_iterator_tag checkedTag)
     {
-        uint num = (uint)((int)((nint)_Last - (nint)_First) >> 2);
-        uint num2 = num;
+        uint count = (uint)((int)((nint)_Last - (nint)_First) >> 2);
         CItem** result;
-        CItem** num3 = (CItem**)((nint)_Dest + (int)(num * 4u));
-        if (num2 > 0u)
+        CItem** destEnd = (CItem**)((nint)_Dest + (int)(count * 4u));
+        if (count > 0u)
         {
-            memmove_s((void*)_Dest, num * 4u, (void*)_First, num * 4u);
-            result = num3;
+            memmove_s((void*)_Dest, count * 4u, (void*)_First, count * 4u);
+            result = destEnd;
         }
         else
         {
-            result = num3;
+            result = destEnd;
         }
         return result;
     }
@@ -3324,8 +3301,8 @@ internal partial class Module1
         else
         {
             *(short*)lpw = 0;
-            int num = MultiByteToWideChar(acp, 0u, lpa, -1, lpw, nChars);
-            if (num == 0)
+            int converted = MultiByteToWideChar(acp, 0u, lpa, -1, lpw, nChars);
+            if (converted == 0)
             {
                 result = null;
             }
@@ -3673,20 +3650,20 @@ internal partial class Module1
         }
         else
         {
-            Native.MapNodes._Node* num;
+            Native.MapNodes._Node* parent;
             // Otherwise the walk climbs while coming up from a right child. The first ancestor
             // reached from a left child is the successor. Climbing past the root reaches the head,
             // which is the end position.
             while (true)
             {
-                num = (Native.MapNodes._Node*)(*(int*)ParentOf((Native.MapNodes._Node*)(*(int*)((nint)self + 4))));
-                if (*IsNil(num) != 0 || *(int*)((nint)self + 4) != *(int*)RightOf(num))
+                parent = (Native.MapNodes._Node*)(*(int*)ParentOf((Native.MapNodes._Node*)(*(int*)((nint)self + 4))));
+                if (*IsNil(parent) != 0 || *(int*)((nint)self + 4) != *(int*)RightOf(parent))
                 {
                     break;
                 }
-                *(int*)((nint)self + 4) = (int)num;
+                *(int*)((nint)self + 4) = (int)parent;
             }
-            *(int*)((nint)self + 4) = (int)num;
+            *(int*)((nint)self + 4) = (int)parent;
         }
     }
 
@@ -3755,32 +3732,32 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void RotateLeft(Native.ItemMap* self, Native.MapNodes._Node* _Wherenode)
     {
-        Native.MapNodes._Node* num = (Native.MapNodes._Node*)(*(int*)RightOf(_Wherenode));
-        *(int*)RightOf(_Wherenode) = *(int*)LeftOf(num);
+        Native.MapNodes._Node* pivot = (Native.MapNodes._Node*)(*(int*)RightOf(_Wherenode));
+        *(int*)RightOf(_Wherenode) = *(int*)LeftOf(pivot);
         // The parent link of a nil leaf is never written, because the head's links hold the
         // leftmost and rightmost nodes.
-        if (*IsNil((Native.MapNodes._Node*)(*(int*)LeftOf(num))) == 0)
+        if (*IsNil((Native.MapNodes._Node*)(*(int*)LeftOf(pivot))) == 0)
         {
-            *(int*)ParentOf((Native.MapNodes._Node*)(*(int*)LeftOf(num))) = (int)_Wherenode;
+            *(int*)ParentOf((Native.MapNodes._Node*)(*(int*)LeftOf(pivot))) = (int)_Wherenode;
         }
-        *(int*)ParentOf(num) = *(int*)ParentOf(_Wherenode);
+        *(int*)ParentOf(pivot) = *(int*)ParentOf(_Wherenode);
         if ((nint)_Wherenode != (nint)(nuint)(uint)(*(int*)RootOf(self)))
         {
             if ((nint)_Wherenode != (nint)(nuint)(uint)(*(int*)LeftOf((Native.MapNodes._Node*)(*(int*)ParentOf(_Wherenode)))))
             {
-                *(int*)RightOf((Native.MapNodes._Node*)(*(int*)ParentOf(_Wherenode))) = (int)num;
+                *(int*)RightOf((Native.MapNodes._Node*)(*(int*)ParentOf(_Wherenode))) = (int)pivot;
             }
             else
             {
-                *(int*)LeftOf((Native.MapNodes._Node*)(*(int*)ParentOf(_Wherenode))) = (int)num;
+                *(int*)LeftOf((Native.MapNodes._Node*)(*(int*)ParentOf(_Wherenode))) = (int)pivot;
             }
         }
         else
         {
-            *(int*)RootOf(self) = (int)num;
+            *(int*)RootOf(self) = (int)pivot;
         }
-        *(int*)LeftOf(num) = (int)_Wherenode;
-        *(int*)ParentOf(_Wherenode) = (int)num;
+        *(int*)LeftOf(pivot) = (int)_Wherenode;
+        *(int*)ParentOf(_Wherenode) = (int)pivot;
     }
 
     internal unsafe static Native.MapNodes._Node* LeftmostNode(Native.MapNodes._Node* _Pnode)
@@ -3795,30 +3772,30 @@ internal partial class Module1
 
     internal unsafe static void RotateRight(Native.ItemMap* self, Native.MapNodes._Node* _Wherenode)
     {
-        Native.MapNodes._Node* num = (Native.MapNodes._Node*)(*(int*)LeftOf(_Wherenode));
-        *(int*)LeftOf(_Wherenode) = *(int*)RightOf(num);
-        if (*IsNil((Native.MapNodes._Node*)(*(int*)RightOf(num))) == 0)
+        Native.MapNodes._Node* pivot = (Native.MapNodes._Node*)(*(int*)LeftOf(_Wherenode));
+        *(int*)LeftOf(_Wherenode) = *(int*)RightOf(pivot);
+        if (*IsNil((Native.MapNodes._Node*)(*(int*)RightOf(pivot))) == 0)
         {
-            *(int*)ParentOf((Native.MapNodes._Node*)(*(int*)RightOf(num))) = (int)_Wherenode;
+            *(int*)ParentOf((Native.MapNodes._Node*)(*(int*)RightOf(pivot))) = (int)_Wherenode;
         }
-        *(int*)ParentOf(num) = *(int*)ParentOf(_Wherenode);
+        *(int*)ParentOf(pivot) = *(int*)ParentOf(_Wherenode);
         if ((nint)_Wherenode != (nint)(nuint)(uint)(*(int*)RootOf(self)))
         {
             if ((nint)_Wherenode != (nint)(nuint)(uint)(*(int*)RightOf((Native.MapNodes._Node*)(*(int*)ParentOf(_Wherenode)))))
             {
-                *(int*)LeftOf((Native.MapNodes._Node*)(*(int*)ParentOf(_Wherenode))) = (int)num;
+                *(int*)LeftOf((Native.MapNodes._Node*)(*(int*)ParentOf(_Wherenode))) = (int)pivot;
             }
             else
             {
-                *(int*)RightOf((Native.MapNodes._Node*)(*(int*)ParentOf(_Wherenode))) = (int)num;
+                *(int*)RightOf((Native.MapNodes._Node*)(*(int*)ParentOf(_Wherenode))) = (int)pivot;
             }
         }
         else
         {
-            *(int*)RootOf(self) = (int)num;
+            *(int*)RootOf(self) = (int)pivot;
         }
-        *(int*)RightOf(num) = (int)_Wherenode;
-        *(int*)ParentOf(_Wherenode) = (int)num;
+        *(int*)RightOf(pivot) = (int)_Wherenode;
+        *(int*)ParentOf(_Wherenode) = (int)pivot;
     }
 
     internal unsafe static void DecrementMapNode(Native.ItemMap.const_iterator* self)
@@ -3843,17 +3820,17 @@ internal partial class Module1
         }
         else
         {
-            Native.MapNodes._Node* num;
+            Native.MapNodes._Node* parent;
             while (true)
             {
-                num = (Native.MapNodes._Node*)(*(int*)ParentOf((Native.MapNodes._Node*)(*(int*)((nint)self + 4))));
+                parent = (Native.MapNodes._Node*)(*(int*)ParentOf((Native.MapNodes._Node*)(*(int*)((nint)self + 4))));
                 // Climbs while coming up from a left child. Reaching the head this way means the
                 // iterator was already at the first element.
-                if (*IsNil(num) != 0 || *(int*)((nint)self + 4) != *(int*)LeftOf(num))
+                if (*IsNil(parent) != 0 || *(int*)((nint)self + 4) != *(int*)LeftOf(parent))
                 {
                     break;
                 }
-                *(int*)((nint)self + 4) = (int)num;
+                *(int*)((nint)self + 4) = (int)parent;
             }
             if (*IsNil((Native.MapNodes._Node*)(*(int*)((nint)self + 4))) != 0)
             {
@@ -3861,7 +3838,7 @@ internal partial class Module1
             }
             else
             {
-                *(int*)((nint)self + 4) = (int)num;
+                *(int*)((nint)self + 4) = (int)parent;
             }
         }
     }
@@ -3877,10 +3854,8 @@ internal partial class Module1
     {
         // 107374182 * 40 = 4294967280, the largest count of 40-byte variable descriptions that
         // still fits in 32 bits.
-        uint num = 107374182;
-        uint num2 = ((0 < num) ? num : 1);
-        uint result = num2;
-        return result;
+        uint count = 107374182;
+        return (0 < count) ? count : 1;
     }
 
     internal unsafe static Native.MapNodes._Node* RightmostNode(Native.MapNodes._Node* _Pnode)
@@ -3896,10 +3871,8 @@ internal partial class Module1
     internal unsafe static uint MapEntryAllocatorMaxSize(Native.MapEntryAllocator* self)
     {
         // 67108863 * 64 = 4294967232, which still fits in 32 bits.
-        uint num = 67108863;
-        uint num2 = ((0 < num) ? num : 1);
-        uint result = num2;
-        return result;
+        uint count = 67108863;
+        return (0 < count) ? count : 1;
     }
 
     internal unsafe static Native.MapNodes._Node* AllocateMapNode(Native.NodeAllocator* self, uint _Count)
@@ -3940,9 +3913,9 @@ internal partial class Module1
     {
         if ((nint)_Left != (nint)_Right)
         {
-            sbyte num = *_Left;
+            sbyte saved = *_Left;
             *_Left = *_Right;
-            *_Right = num;
+            *_Right = saved;
         }
     }
 
