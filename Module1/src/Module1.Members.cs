@@ -177,44 +177,37 @@ internal partial class Module1
     /// </summary>
     internal unsafe static Native._Container_base_aux* GetContainer(Native._Iterator_base_aux* self)
     {
-        Native._Container_base_aux* result = GetAuxContainer((Native._Aux_cont*)(*(int*)self));
-        return result;
+        return GetAuxContainer((Native._Aux_cont*)(*(int*)self));
     }
 
     internal unsafe static CItem** AllocateItemBlock(uint _Count, int hint)
     {
-        CItem** result = (CItem**)@new(_Count * 4u);
-        return result;
+        return (CItem**)@new(_Count * 4u);
     }
 
     internal unsafe static CControlItem** AllocateControlItemBlock(uint _Count, int hint)
     {
-        CControlItem** result = (CControlItem**)@new(_Count * 4u);
-        return result;
+        return (CControlItem**)@new(_Count * 4u);
     }
 
     internal unsafe static BasicString* AllocateStringBlock(uint _Count, int hint)
     {
-        BasicString* result = (BasicString*)@new(_Count * 28u);
-        return result;
+        return (BasicString*)@new(_Count * 28u);
     }
 
     internal unsafe static APIDymosim.VariableDescription* AllocateVariableBlock(uint _Count, int hint)
     {
-        APIDymosim.VariableDescription* result = (APIDymosim.VariableDescription*)@new(_Count * 40u);
-        return result;
+        return (APIDymosim.VariableDescription*)@new(_Count * 40u);
     }
 
     internal unsafe static Native.MapNodes._Node* AllocateMapNodeBlock(uint _Count, int hint)
     {
-        Native.MapNodes._Node* result = (Native.MapNodes._Node*)@new(_Count * 80u);
-        return result;
+        return (Native.MapNodes._Node*)@new(_Count * 80u);
     }
 
     internal unsafe static Native._Aux_cont* AllocateAuxBlock(uint _Count, int hint)
     {
-        Native._Aux_cont* result = (Native._Aux_cont*)@new(_Count * 4u);
-        return result;
+        return (Native._Aux_cont*)@new(_Count * 4u);
     }
 
     internal static void ThrowItemsTooLong()
@@ -306,8 +299,7 @@ internal partial class Module1
             _Dest = (BasicString*)((nint)_Dest + 28);
             _First = (BasicString*)((nint)_First + 28);
         }
-        BasicString* result = _Dest;
-        return result;
+        return _Dest;
     }
 
     internal unsafe static APIDymosim.VariableDescription* CopyVariablesUnchecked(Native.VariableIterator _First, Native.VariableIterator _Last, APIDymosim.VariableDescription* _Dest, Native.VariableAllocator* _Al)
@@ -320,8 +312,7 @@ internal partial class Module1
             _Dest = (APIDymosim.VariableDescription*)((nint)_Dest + 40);
             first = (APIDymosim.VariableDescription*)((nint)first + 40);
         }
-        APIDymosim.VariableDescription* result = _Dest;
-        return result;
+        return _Dest;
     }
 
     /// <summary>
@@ -479,14 +470,12 @@ internal partial class Module1
 
     internal unsafe static CItemNode* InsertRootNode(CItemTree* self, void* pData, sbyte* pszName, CItemNode* hInsertAfter)
     {
-        CItemNode* result = LinkItemNode(NewItemNode(pData, pszName, null), (int*)((nint)self + 4), null, hInsertAfter);
-        return result;
+        return LinkItemNode(NewItemNode(pData, pszName, null), (int*)((nint)self + 4), null, hInsertAfter);
     }
 
     internal unsafe static CItemNode* InsertChildNode(CItemTree* self, void* pData, sbyte* pszName, CItemNode* hParent, CItemNode* hInsertAfter)
     {
-        CItemNode* result = LinkItemNode(NewItemNode(pData, pszName, hParent), (int*)((nint)hParent + 20), (int*)((nint)hParent + 24), hInsertAfter);
-        return result;
+        return LinkItemNode(NewItemNode(pData, pszName, hParent), (int*)((nint)hParent + 20), (int*)((nint)hParent + 24), hInsertAfter);
     }
 
     /// <summary>
@@ -601,8 +590,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int SetKeyStringValue(CKey* self, nint pszValueName, sbyte* pszValue)
     {
-        int result = RegSetValueExA((HKEY__*)(*(int*)self), (sbyte*)pszValueName, 0u, 1u, (byte*)pszValue, strlen(pszValue) + 1);
-        return result;
+        return RegSetValueExA((HKEY__*)(*(int*)self), (sbyte*)pszValueName, 0u, 1u, (byte*)pszValue, strlen(pszValue) + 1);
     }
 
     /// <summary>
